@@ -660,8 +660,8 @@ Public Class Warrant
                 DeltaElasticity = CDbl(DeltaElasticity).ToString("0.0000")
             End If
             ' A zero turnover becomes empty, so RefreshVolume skips row 21 and the cell keeps its
-            ' earlier text.
-            If Turnover = 0 Then
+            ' earlier text. Val reads an empty Turnover as zero too.
+            If Val(Turnover) = 0 Then
                 Turnover = ""
             End If
 
@@ -711,7 +711,7 @@ Public Class Warrant
             If FlagPassDataIn = True Then
 
                 If wcWar.gridlist.TextMatrix(4, Column) <> LastPrice Then
-                    If FlagPassDataIn Then
+                    If wcWar.Flash Then
                         ' No SynchronizingObject is set, so Elapsed is raised on a thread-pool
                         ' thread every 500 ms until the timer is stopped.
                         Dim timer As New Timers.Timer()
@@ -725,7 +725,7 @@ Public Class Warrant
                 ' This test must run before row 6 is rewritten, for the same reason as the row 4
                 ' test.
                 If CDbl(wcWar.gridlist.TextMatrix(6, Column)) <> LastStkPrice Then
-                    If FlagPassDataIn Then
+                    If wcWar.Flash Then
                         Dim timer2 As New Timers.Timer()
                         Dim cFlashstk As New clsFlashActive(wcWar, Me, 6, Column)
                         timer2.Enabled = True

@@ -2417,6 +2417,7 @@ Public Class wcWarrant
 
                 End If
                 FlagRemove = False
+                arrRemoveSymbol = ""
             End If
 
         Catch ex As Exception

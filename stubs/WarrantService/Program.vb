@@ -1,6 +1,7 @@
 ' Stand-in for the market-data SOAP service that the control's wsRef.Service client calls. It
 ' listens on the loopback prefix given as its first argument (e.g. http://127.0.0.1:8731/), answers
-' ReturnValue(keyauth, code, param) in SOAP 1.1 or 1.2, as asked, and prints one line per request.
+' ReturnValue(keyauth, code, param) in SOAP 1.1 or 1.2, as asked, and prints one line per request
+' (SOAP version, keyauth, code, param).
 ' Code "032" is computed on each request from the CSV files in data/ (or the folder given as the
 ' second argument).
 Module Program
@@ -57,7 +58,7 @@ Module Program
         Dim strKey As String = ReadParam(oDoc, oNs, "keyauth")
         Dim strCode As String = ReadParam(oDoc, oNs, "code")
         Dim strParam As String = ReadParam(oDoc, oNs, "param")
-        Console.WriteLine("keyauth=" & strKey & vbTab & "code=" & strCode & vbTab & "param=" & strParam)
+        Console.WriteLine("soap=" & If(bSoap12, "1.2", "1.1") & vbTab & "keyauth=" & strKey & vbTab & "code=" & strCode & vbTab & "param=" & strParam)
 
         Dim strBody As String
         If strCode = "032" Then
