@@ -44,6 +44,21 @@ Public Class ServiceFixture
     End Sub
 End Class
 
+' Each test gets a new form and control, and closes them after.
+Public MustInherit Class HostFixture
+    Protected H As Host
+
+    <SetUp>
+    Public Sub Create()
+        H = New Host()
+    End Sub
+
+    <TearDown>
+    Public Sub Close()
+        H.Dispose()
+    End Sub
+End Class
+
 Public Class Host
     Implements IDisposable
 

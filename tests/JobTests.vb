@@ -2,17 +2,7 @@
 ' service. Slot i of a page is grid column i + 2.
 <TestFixture>
 Public Class JobTests
-    Private H As Host
-
-    <SetUp>
-    Public Sub Create()
-        H = New Host()
-    End Sub
-
-    <TearDown>
-    Public Sub Close()
-        H.Dispose()
-    End Sub
+    Inherits HostFixture
 
     <Test>
     Public Sub LoadControlBuildsTwentyFiveLabelledRowsWithEnterHeaders()

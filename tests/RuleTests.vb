@@ -1,17 +1,7 @@
 ' The rules that the jobs rest on: colours, signs, dates, the feed gate and the mended slips.
 <TestFixture>
 Public Class RuleTests
-    Private H As Host
-
-    <SetUp>
-    Public Sub Create()
-        H = New Host()
-    End Sub
-
-    <TearDown>
-    Public Sub Close()
-        H.Dispose()
-    End Sub
+    Inherits HostFixture
 
     Private Function Trade(ByVal strPrice As String, ByVal strChange As String) As Color
         H.DataIn("LE|ALPHA-W1|11:00:00|" & strPrice & "|" & strChange & "|0|3.00|100|100|0|3.90|2.10|9")
