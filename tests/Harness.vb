@@ -159,10 +159,6 @@ Public Class Host
         End If
     End Sub
 
-    Public Sub DataIn(ByVal strLine As String)
-        Ctl.DataIn(strLine)
-    End Sub
-
     Public Function ItemChanged(ByVal nPage As Integer, ByVal nSlot As Integer, ByVal strName As String) As String
         Dim strKey As String = "ItemChanged|" & nPage & "|" & nSlot & "|" & strName & "|"
         Dim strFound As String = Events.LastOrDefault(Function(x) x.StartsWith(strKey))

@@ -4,7 +4,7 @@ Public Class RuleTests
     Inherits HostFixture
 
     Private Function Trade(ByVal strPrice As String, ByVal strChange As String) As Color
-        H.DataIn("LE|ALPHA-W1|11:00:00|" & strPrice & "|" & strChange & "|0|3.00|100|100|0|3.90|2.10|9")
+        H.Ctl.DataIn("LE|ALPHA-W1|11:00:00|" & strPrice & "|" & strChange & "|0|3.00|100|100|0|3.90|2.10|9")
         Return H.Ctl.gridlist.ForeColorMatrix(4, 2)
     End Function
 
@@ -17,7 +17,7 @@ Public Class RuleTests
         Assert.AreEqual(H.Ctl.UpColor, Trade("3.20", "0.20"))
         Assert.AreEqual(H.Ctl.DownColor, Trade("2.90", "-0.10"))
         Assert.AreEqual(H.Ctl.NoChgColor, Trade("3.00", "0"))
-        H.DataIn("LE|ALPHA|11:00:05|17.85|4.12|30.01|13.73|100|100|1|17.85|9.61|10")
+        H.Ctl.DataIn("LE|ALPHA|11:00:05|17.85|4.12|30.01|13.73|100|100|1|17.85|9.61|10")
         Assert.AreEqual(H.Ctl.CeilingColor, H.Ctl.gridlist.ForeColorMatrix(6, 2))
     End Sub
 
@@ -46,13 +46,13 @@ Public Class RuleTests
         Assert.AreEqual("1.54", H.Cell(10, 2))
 
         H.Ctl.DateNow = "2027-01-05 09:30:00"
-        H.DataIn("LE|ALPHA-W1|11:00:00|3.20|0.20|6.67|3.00|100|100|0|3.90|2.10|9")
+        H.Ctl.DataIn("LE|ALPHA-W1|11:00:00|3.20|0.20|6.67|3.00|100|100|0|3.90|2.10|9")
         Assert.AreEqual("2027-1-5", H.Ctl.DateNow)
         Assert.AreEqual("1.48", H.Cell(10, 2))
 
         H.Ctl.booBudistDate = True
         H.Ctl.DateNow = "2027-01-05 09:30:00"
-        H.DataIn("LE|ALPHA-W1|11:00:01|3.30|0.30|10.00|3.00|100|100|0|3.90|2.10|10")
+        H.Ctl.DataIn("LE|ALPHA-W1|11:00:01|3.30|0.30|10.00|3.00|100|100|0|3.90|2.10|10")
         Assert.AreEqual("2027-01-05 09:30:00", H.Ctl.DateNow)
         Assert.AreEqual("1.48", H.Cell(10, 2))
     End Sub
@@ -60,19 +60,19 @@ Public Class RuleTests
     <Test>
     Public Sub FeedLinesOfOtherTypesOrDuringARequestAreIgnored()
         H.Load("ALPHA-W1;;;")
-        H.DataIn("PD|ALPHA-W1|11:00:00|3.50|0.50|16.67|3.00|100|100|0|3.90|2.10|9")
+        H.Ctl.DataIn("PD|ALPHA-W1|11:00:00|3.50|0.50|16.67|3.00|100|100|0|3.90|2.10|9")
         Assert.AreEqual("3.10", H.Cell(4, 2))
 
         H.Events.Clear()
         H.Ctl.LoadSymbolList("BETA-C1;;;", "253;;;", ";;;", "2.5;;;", 1)
-        H.DataIn("LE|ALPHA-W1|11:00:00|3.50|0.50|16.67|3.00|100|100|0|3.90|2.10|9")
+        H.Ctl.DataIn("LE|ALPHA-W1|11:00:00|3.50|0.50|16.67|3.00|100|100|0|3.90|2.10|9")
         H.WaitEvent("LoadComplete||")
         H.Ctl.SetPageIndex(0)
         Assert.AreEqual("3.10", H.Cell(4, 2))
     End Sub
 
     Private Function Flashes(ByVal strPrice As String) As Boolean
-        H.DataIn("LE|ALPHA-W1|11:00:00|" & strPrice & "|0.10|3.33|3.00|100|100|0|3.90|2.10|9")
+        H.Ctl.DataIn("LE|ALPHA-W1|11:00:00|" & strPrice & "|0.10|3.33|3.00|100|100|0|3.90|2.10|9")
         Dim dtEnd As Date = Now.AddMilliseconds(1400)
         Do While Now < dtEnd
             If H.Ctl.gridlist.BackColorMatrix(4, 2) = H.Ctl.FlashColor Then Return True
@@ -103,7 +103,7 @@ Public Class RuleTests
     Public Sub AWarrantWithZeroTurnoverKeepsRecalculating()
         H.Load("ALPHA-W2;;;")
         Assert.AreEqual("", H.Cell(21, 2))
-        H.DataIn("LE|ALPHA|11:00:05|14.50|0.77|5.61|13.73|1000|100|1|17.85|9.61|10")
+        H.Ctl.DataIn("LE|ALPHA|11:00:05|14.50|0.77|5.61|13.73|1000|100|1|17.85|9.61|10")
         Assert.AreEqual("14.50", H.Cell(6, 2))
         Assert.IsFalse(H.Events.Any(Function(x) x.StartsWith("SendErrorMsg|")))
     End Sub

@@ -244,6 +244,8 @@ Namespace TorneRel.Libraries.StockGridView
             Dim g As Graphics = e.Graphics
             g.Clear(BackColor)
             Dim nHeight As Integer = RowHeight
+            ' One font for each style in use, made once a paint.
+            Dim dicFonts As New Dictionary(Of FontStyle, Font)
             Using oFormat As New StringFormat(StringFormatFlags.NoWrap), oPen As New Pen(BorderColor)
                 oFormat.LineAlignment = StringAlignment.Center
                 oFormat.Trimming = StringTrimming.EllipsisCharacter
@@ -271,12 +273,16 @@ Namespace TorneRel.Libraries.StockGridView
                         If oCell.FormatString <> "" AndAlso IsNumeric(strText) Then strText = Format(CDbl(strText), oCell.FormatString)
                         oFormat.Alignment = If(oCell.Align = TextAlign.LeftCenter, StringAlignment.Near, StringAlignment.Center)
                         Dim nStyle As FontStyle = If(oCell.Bold, FontStyle.Bold, FontStyle.Regular) Or If(oCell.Underline, FontStyle.Underline, FontStyle.Regular)
-                        Using oFont As New Font(FontName, FontSize, nStyle), oBrush As New SolidBrush(oCell.ForeColor)
-                            g.DrawString(strText, oFont, oBrush, New RectangleF(oRect.X + 2, oRect.Y, oRect.Width - 4, oRect.Height), oFormat)
+                        If Not dicFonts.ContainsKey(nStyle) Then dicFonts(nStyle) = New Font(FontName, FontSize, nStyle)
+                        Using oBrush As New SolidBrush(oCell.ForeColor)
+                            g.DrawString(strText, dicFonts(nStyle), oBrush, New RectangleF(oRect.X + 2, oRect.Y, oRect.Width - 4, oRect.Height), oFormat)
                         End Using
                     Next
                 Next
             End Using
+            For Each oFont As Font In dicFonts.Values
+                oFont.Dispose()
+            Next
         End Sub
 
         ' Raises MouseLeave for the cell the pointer left and MouseOver for the cell it entered.

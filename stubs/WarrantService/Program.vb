@@ -7,8 +7,8 @@
 Module Program
     Private Const SoapNs As String = "http://tempuri.org/"
     Private ReadOnly oEncrypt As New TorneRel.Libraries.EncryptCharacter.EncryptCharacter
-    Private dicWarrants As New Dictionary(Of String, String())(StringComparer.OrdinalIgnoreCase)
-    Private dicUnderlyings As New Dictionary(Of String, String())(StringComparer.OrdinalIgnoreCase)
+    Private dicWarrants As Dictionary(Of String, String())
+    Private dicUnderlyings As Dictionary(Of String, String())
 
     Function Main(ByVal args() As String) As Integer
         If args.Length < 1 Then
