@@ -572,7 +572,7 @@ Public Class Warrant
                     InStr(oitem, ":", CompareMethod.Text) > 0 Then
                     sGetformatTime = "yyyy-MM-dd HH:mm:ss"
                 ElseIf InStr(oitem, "-", CompareMethod.Text) > 0 AndAlso _
-                       InStr(oitem, ":", CompareMethod.Text) < 0 Then
+                       InStr(oitem, ":", CompareMethod.Text) = 0 Then
                     sGetformatTime = "yyyy-MM-dd"
                 Else
                     sGetformatTime = "HH:mm:ss"

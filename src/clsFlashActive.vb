@@ -42,7 +42,10 @@ Public Class clsFlashActive
                 sender.stop()
             End If
         Catch ex As Exception
-            Throw New Exception
+            ' The timer swallows what Elapsed throws, so the flash stops here and the error is
+            ' reported as the control reports its own.
+            sender.stop()
+            Call DetectErrorMsg(System.Reflection.MethodInfo.GetCurrentMethod.DeclaringType.ToString & ", " & System.Reflection.MethodInfo.GetCurrentMethod.ToString, ex)
         End Try
     End Sub
 End Class

@@ -496,6 +496,9 @@ Public Class wcWarrant
                 ' The page index selects which page is filled, and that page also becomes the
                 ' active page.
                 oPages.ActivePage = oPages.ListOfWarrants(_IdxPage)
+                ' Entries not yet reported (their reply failed) were trimmed below; new ones join
+                ' them after a '|'.
+                If Not arrRemoveSymbol = "" Then arrRemoveSymbol = arrRemoveSymbol & "|"
                 For i As Integer = 0 To SymbolList.Length - 1
                     If CheckInAutoComplete(SymbolList(i)) = True Then
                         oPages.ActivePage.Warrants(i).Share = SymbolList(i)
@@ -647,6 +650,7 @@ Public Class wcWarrant
     End Property
     Private Sub GetDC()
         Try
+            If gDC IsNot Nothing Then gDC.Dispose()
             gDC = System.Drawing.Graphics.FromHwnd(PictureBox1.Handle)
 
         Catch ex As Exception
@@ -1732,7 +1736,8 @@ Public Class wcWarrant
             Dim Top As Long
 
             If gridlist.OnMouseDown(e.X, e.Y) And FlagGetWs = True Then
-                Dim aFont As New Font(m_FontName, m_FontSize)
+                ' The symbol box already holds this font (SetFontSize, SetFontName, OnSpaceBar).
+                Dim aFont As Font = ComboBox_AutoComplete.Font
                 Dim Row As Integer = gridlist.RowSel
                 If gridlist.ColSel = 1 Then Exit Sub
                 ' ActiveWarrant becomes the target of the edit about to open. The Enter, selection
@@ -2020,7 +2025,7 @@ Public Class wcWarrant
             Dim index As Integer = oPages.ActivePage.Warrants.IndexOf(oPages.ActiveWarrant)
             If index = 0 Then
                 If oPages.ActiveWarrant.Column <= oPages.ActivePage.Warrants.Count Then
-                    oPages.ActiveWarrant = oPages.ActivePage.Warrants(oPages.ActiveWarrant.Column)
+                    oPages.ActiveWarrant = oPages.ActivePage.Warrants(oPages.ActivePage.Warrants.Count - 1)
                     Exit Sub
                 End If
             Else

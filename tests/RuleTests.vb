@@ -88,15 +88,34 @@ Public Class RuleTests
         Assert.IsFalse(Flashes("3.20"))
         H.Ctl.Flash = True
         Assert.IsTrue(Flashes("3.30"))
+
+        ' An error while flashing (here the page is not set) stops the flash and is reported once.
+        Host.WaitFor(Function() H.Ctl.gridlist.BackColorMatrix(4, 2) = H.Ctl.BgColor, "the flash to end")
+        H.Ctl.DataIn("LE|ALPHA-W1|11:00:00|3.40|0.40|13.33|3.00|100|100|0|3.90|2.10|9")
+        Dim oPage As ListOfWarrant = H.Ctl.oPages.ActivePage
+        H.Events.Clear()
+        H.Ctl.oPages.ActivePage = Nothing
+        Host.WaitFor(Function() H.Events.Count > 0, "the flash error")
+        Host.Pump(1200)
+        H.Ctl.oPages.ActivePage = oPage
+        Assert.AreEqual(1, H.Events.Count)
+        StringAssert.StartsWith("SendErrorMsg|prjWarrantMultiPage.clsFlashActive", H.Events(0))
     End Sub
 
     <Test>
-    Public Sub EachLoadReportsOnlyItsOwnUnknownSlots()
+    Public Sub EachLoadReportsItsOwnUnknownSlotsAndThoseOfAFailedLoad()
         H.Load("NOPE-A;ALPHA-W1;;")
         Assert.AreEqual("", H.ItemChanged(0, 0, "SymbolList"))
         H.Load(";;NOPE-B;ALPHA-W1")
         Assert.AreEqual("", H.ItemChanged(0, 2, "SymbolList"))
         Assert.IsNull(H.ItemChanged(0, 0, "SymbolList"))
+
+        H.Ctl.URL = "http://127.0.0.1:" & ServiceFixture.FreePort() & "/"
+        H.Load("NOPE-C;;;")
+        H.Ctl.URL = ServiceFixture.Url
+        H.Load(";NOPE-D;;ALPHA-W1")
+        Assert.AreEqual("", H.ItemChanged(0, 0, "SymbolList"))
+        Assert.AreEqual("", H.ItemChanged(0, 1, "SymbolList"))
     End Sub
 
     <Test>
