@@ -29,6 +29,8 @@ Namespace TorneRel.Libraries.StockGridView
         Private m_TopRow As Integer = 1
         Private m_OverRow As Integer = -1
         Private m_OverCol As Integer = -1
+        Private m_RowHeight As Integer
+        Private m_RowHeightFont As String = ""
 
         Public Property RowSel As Integer
         Public Property ColSel As Integer
@@ -162,11 +164,16 @@ Namespace TorneRel.Libraries.StockGridView
             End Set
         End Property
 
+        ' Measured once for each FontName and FontSize, not on every paint and mouse move.
         Private ReadOnly Property RowHeight As Integer
             Get
-                Using oFont As New Font(FontName, FontSize)
-                    Return oFont.Height + 6
-                End Using
+                If m_RowHeightFont <> FontName & "|" & FontSize Then
+                    Using oFont As New Font(FontName, FontSize)
+                        m_RowHeight = oFont.Height + 6
+                    End Using
+                    m_RowHeightFont = FontName & "|" & FontSize
+                End If
+                Return m_RowHeight
             End Get
         End Property
 
