@@ -3,7 +3,7 @@ Public Enum ColumnIndex
     Share = 1
     ''' <summary>
     ''' Later members count up from Share, so inserting or reordering one shifts every following
-    ''' grid column index.
+    ''' grid row.
     ''' </summary>
     LastUpdate
     ClosePrice

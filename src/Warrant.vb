@@ -467,60 +467,60 @@ Public Class Warrant
     Public Sub ShowData(ByVal War As wcWarrant)
         Try
             With War
-                .gridlist.TextMatrix(1, Column) = Share
+                .gridlist.TextMatrix(ColumnIndex.Share, Column) = Share
 
                 If IsDate(LastUpdate) = True Then
-                    .gridlist.TextMatrix(2, Column) = CDate(LastUpdate).ToString("dd/MM/yy HH:mm:ss")
+                    .gridlist.TextMatrix(ColumnIndex.LastUpdate, Column) = CDate(LastUpdate).ToString("dd/MM/yy HH:mm:ss")
                 Else
-                    .gridlist.TextMatrix(2, Column) = LastUpdate
+                    .gridlist.TextMatrix(ColumnIndex.LastUpdate, Column) = LastUpdate
                 End If
                 ' CDbl of the formatted Prev relies on the en-US culture to parse thousands
                 ' separators.
-                .gridlist.TextMatrix(3, Column) = Format(CDbl(Prev), "#,##0.00")
-                .gridlist.TextMatrix(4, Column) = FormatNumber(LastPrice, 2, , , )
+                .gridlist.TextMatrix(ColumnIndex.ClosePrice, Column) = Format(CDbl(Prev), "#,##0.00")
+                .gridlist.TextMatrix(ColumnIndex.LastPrice, Column) = FormatNumber(LastPrice, 2, , , )
 
                 ' With no previous price the percent change cannot be computed, so "N/A" is shown.
                 If CDbl(Prev) = 0 Then
-                    .gridlist.TextMatrix(5, Column) = "N/A"
+                    .gridlist.TextMatrix(ColumnIndex.PerCentChange, Column) = "N/A"
                 Else
                     If IsNumeric(PerCentChange) Then
-                        .gridlist.TextMatrix(5, Column) = Format(CDbl(PerCentChange), "#,##0.00")
+                        .gridlist.TextMatrix(ColumnIndex.PerCentChange, Column) = Format(CDbl(PerCentChange), "#,##0.00")
                     Else
-                        .gridlist.TextMatrix(5, Column) = PerCentChange
+                        .gridlist.TextMatrix(ColumnIndex.PerCentChange, Column) = PerCentChange
                     End If
                 End If
-                .gridlist.FormatStringMatrix(6, Column) = "#,##0.00"
-                .gridlist.TextMatrix(6, Column) = Format(CDbl(LastStkPrice), "#,##0.00")
+                .gridlist.FormatStringMatrix(ColumnIndex.LastStkPrice, Column) = "#,##0.00"
+                .gridlist.TextMatrix(ColumnIndex.LastStkPrice, Column) = Format(CDbl(LastStkPrice), "#,##0.00")
 
                 If IsDate(ExpirationDate) Then
-                    .gridlist.TextMatrix(7, Column) = CDate(ExpirationDate).ToString("dd/MM/yy")
+                    .gridlist.TextMatrix(ColumnIndex.ExpirationDate, Column) = CDate(ExpirationDate).ToString("dd/MM/yy")
                 Else
-                    .gridlist.TextMatrix(7, Column) = ExpirationDate
+                    .gridlist.TextMatrix(ColumnIndex.ExpirationDate, Column) = ExpirationDate
                 End If
-                .gridlist.TextMatrix(8, Column) = FormatNumber(ConversionRatio, 4, , , )
-                .gridlist.TextMatrix(9, Column) = ExcercisePrice
-                .gridlist.TextMatrix(10, Column) = CDbl(Period).ToString("0.00")
-                .gridlist.TextMatrix(11, Column) = FormatNumber(DividentYield, 2, , , )
-                .gridlist.TextMatrix(12, Column) = FormatNumber(RiskFreeRate, 2, , , )
-                .gridlist.TextMatrix(13, Column) = Trading
-                .gridlist.TextMatrix(14, Column) = Format(CDbl(Volatility), "#,##0.00") & "%"
-                .gridlist.TextMatrix(15, Column) = BlackScholes
-                .gridlist.TextMatrix(16, Column) = Format(CDbl(AllInPremium), "#,##0.00")
-                .gridlist.TextMatrix(17, Column) = Format(CDbl(PremiumOnBS), "#,##0.00")
-                .gridlist.TextMatrix(18, Column) = FormatNumber(GearingRatio, 2, , , )
-                .gridlist.TextMatrix(19, Column) = Format(CDbl(Delta), "#,##0.0000")
-                .gridlist.TextMatrix(20, Column) = Format(CDbl(DeltaElasticity), "#,##0.0000")
+                .gridlist.TextMatrix(ColumnIndex.ConversionRatio, Column) = FormatNumber(ConversionRatio, 4, , , )
+                .gridlist.TextMatrix(ColumnIndex.ExcercisePrice, Column) = ExcercisePrice
+                .gridlist.TextMatrix(ColumnIndex.Period, Column) = CDbl(Period).ToString("0.00")
+                .gridlist.TextMatrix(ColumnIndex.DividentYield, Column) = FormatNumber(DividentYield, 2, , , )
+                .gridlist.TextMatrix(ColumnIndex.RiskFreeRate, Column) = FormatNumber(RiskFreeRate, 2, , , )
+                .gridlist.TextMatrix(ColumnIndex.Trading, Column) = Trading
+                .gridlist.TextMatrix(ColumnIndex.Volatility, Column) = Format(CDbl(Volatility), "#,##0.00") & "%"
+                .gridlist.TextMatrix(ColumnIndex.BlackScholes, Column) = BlackScholes
+                .gridlist.TextMatrix(ColumnIndex.AllInPremium, Column) = Format(CDbl(AllInPremium), "#,##0.00")
+                .gridlist.TextMatrix(ColumnIndex.PremiumOnBS, Column) = Format(CDbl(PremiumOnBS), "#,##0.00")
+                .gridlist.TextMatrix(ColumnIndex.GearingRatio, Column) = FormatNumber(GearingRatio, 2, , , )
+                .gridlist.TextMatrix(ColumnIndex.Delta, Column) = Format(CDbl(Delta), "#,##0.0000")
+                .gridlist.TextMatrix(ColumnIndex.DeltaElasticity, Column) = Format(CDbl(DeltaElasticity), "#,##0.0000")
                 RefreshVolume(War)
-                .gridlist.TextMatrix(22, Column) = CDbl(NoWarrant).ToString("#,##0")
+                .gridlist.TextMatrix(ColumnIndex.NoWarrant, Column) = CDbl(NoWarrant).ToString("#,##0")
                 ' A positive difference is shown as "(D)", and zero or a negative one as "(P)".
                 ' Only the absolute value is printed.
                 If DiscountPremium > 0.0 Then
-                    .gridlist.TextMatrix(23, Column) = "(D) " & FormatNumber(Math.Abs(DiscountPremium), 2, , , )
+                    .gridlist.TextMatrix(ColumnIndex.DiscountPremium, Column) = "(D) " & FormatNumber(Math.Abs(DiscountPremium), 2, , , )
                 Else
-                    .gridlist.TextMatrix(23, Column) = "(P) " & FormatNumber(Math.Abs(DiscountPremium), 2, , , )
+                    .gridlist.TextMatrix(ColumnIndex.DiscountPremium, Column) = "(P) " & FormatNumber(Math.Abs(DiscountPremium), 2, , , )
                 End If
-                .gridlist.TextMatrix(24, Column) = FormatNumber(Math.Abs(PerDiscountPremium), 2, , , )
-                .gridlist.TextMatrix(25, Column) = InOutMoney
+                .gridlist.TextMatrix(ColumnIndex.PerDiscountPremium, Column) = FormatNumber(Math.Abs(PerDiscountPremium), 2, , , )
+                .gridlist.TextMatrix(ColumnIndex.InOutMoney, Column) = InOutMoney
 
 
             End With
@@ -694,28 +694,28 @@ Public Class Warrant
                 InOutMoney = FormatNumber(InOutMoney, 2, , , )
             End If
 
-            wcWar.gridlist.TextMatrix(1, Column) = Share
+            wcWar.gridlist.TextMatrix(ColumnIndex.Share, Column) = Share
 
             If IsDate(LastUpdate) = True Then
-                wcWar.gridlist.TextMatrix(2, Column) = CDate(LastUpdate).ToString("dd/MM/yy HH:mm:ss")
+                wcWar.gridlist.TextMatrix(ColumnIndex.LastUpdate, Column) = CDate(LastUpdate).ToString("dd/MM/yy HH:mm:ss")
 
             Else
-                wcWar.gridlist.TextMatrix(2, Column) = LastUpdate
+                wcWar.gridlist.TextMatrix(ColumnIndex.LastUpdate, Column) = LastUpdate
             End If
 
-            wcWar.gridlist.TextMatrix(3, Column) = Format(CDbl(Prev), "#,##0.00")
+            wcWar.gridlist.TextMatrix(ColumnIndex.ClosePrice, Column) = Format(CDbl(Prev), "#,##0.00")
             ' The price cells are compared before rows 4 and 6 are overwritten below. Moving the
             ' writes above this block would stop the flashing. Row 4 compares formatted text with
             ' formatted text (LastPrice and ChkVal both use "#,##0.00"), so an unchanged price
             ' does not flash.
             If FlagPassDataIn = True Then
 
-                If wcWar.gridlist.TextMatrix(4, Column) <> LastPrice Then
+                If wcWar.gridlist.TextMatrix(ColumnIndex.LastPrice, Column) <> LastPrice Then
                     If wcWar.Flash Then
                         ' No SynchronizingObject is set, so Elapsed is raised on a thread-pool
                         ' thread every 500 ms until the timer is stopped.
                         Dim timer As New Timers.Timer()
-                        Dim cFlash As New clsFlashActive(wcWar, Me, 4, Column)
+                        Dim cFlash As New clsFlashActive(wcWar, Me, ColumnIndex.LastPrice, Column)
                         timer.Enabled = True
                         timer.Interval = 500
                         AddHandler timer.Elapsed, AddressOf cFlash.FlashActive
@@ -724,10 +724,10 @@ Public Class Warrant
 
                 ' This test must run before row 6 is rewritten, for the same reason as the row 4
                 ' test.
-                If CDbl(wcWar.gridlist.TextMatrix(6, Column)) <> LastStkPrice Then
+                If CDbl(wcWar.gridlist.TextMatrix(ColumnIndex.LastStkPrice, Column)) <> LastStkPrice Then
                     If wcWar.Flash Then
                         Dim timer2 As New Timers.Timer()
-                        Dim cFlashstk As New clsFlashActive(wcWar, Me, 6, Column)
+                        Dim cFlashstk As New clsFlashActive(wcWar, Me, ColumnIndex.LastStkPrice, Column)
                         timer2.Enabled = True
                         timer2.Interval = 500
                         AddHandler timer2.Elapsed, AddressOf cFlashstk.FlashActive
@@ -736,58 +736,58 @@ Public Class Warrant
             End If
 
 
-            wcWar.gridlist.TextUnderlineMatrix(4, Column) = True
-            wcWar.gridlist.TextMatrix(4, Column) = ChkVal(LastPrice)
+            wcWar.gridlist.TextUnderlineMatrix(ColumnIndex.LastPrice, Column) = True
+            wcWar.gridlist.TextMatrix(ColumnIndex.LastPrice, Column) = ChkVal(LastPrice)
 
             ' With no previous price the percent change cannot be computed, so "N/A" is shown.
             If CDbl(Prev) = 0 Then
-                wcWar.gridlist.TextMatrix(5, Column) = "N/A"
+                wcWar.gridlist.TextMatrix(ColumnIndex.PerCentChange, Column) = "N/A"
             Else
                 If IsNumeric(PerCentChange) Then
-                    wcWar.gridlist.TextMatrix(5, Column) = Format(CDbl(PerCentChange), "#,##0.00")
+                    wcWar.gridlist.TextMatrix(ColumnIndex.PerCentChange, Column) = Format(CDbl(PerCentChange), "#,##0.00")
                 Else
-                    wcWar.gridlist.TextMatrix(5, Column) = PerCentChange
+                    wcWar.gridlist.TextMatrix(ColumnIndex.PerCentChange, Column) = PerCentChange
                 End If
             End If
             ' Cleared after the flash checks, so a later call without new data redraws the column
             ' without flashing.
             FlagPassDataIn = False
 
-            wcWar.gridlist.FormatStringMatrix(6, Column) = "#,##0.00"
-            wcWar.gridlist.TextMatrix(6, Column) = CDbl(ChkVal(LastStkPrice)).ToString("#,##0.00")
+            wcWar.gridlist.FormatStringMatrix(ColumnIndex.LastStkPrice, Column) = "#,##0.00"
+            wcWar.gridlist.TextMatrix(ColumnIndex.LastStkPrice, Column) = CDbl(ChkVal(LastStkPrice)).ToString("#,##0.00")
             If IsDate(ExpirationDate) Then
-                wcWar.gridlist.TextMatrix(7, Column) = CDate(ExpirationDate).ToString("dd/MM/yy")
+                wcWar.gridlist.TextMatrix(ColumnIndex.ExpirationDate, Column) = CDate(ExpirationDate).ToString("dd/MM/yy")
             Else
-                wcWar.gridlist.TextMatrix(7, Column) = ExpirationDate
+                wcWar.gridlist.TextMatrix(ColumnIndex.ExpirationDate, Column) = ExpirationDate
             End If
 
-            wcWar.gridlist.TextMatrix(8, Column) = FormatNumber(ConversionRatio, 4, , , )
-            wcWar.gridlist.TextMatrix(9, Column) = ExcercisePrice
-            wcWar.gridlist.TextMatrix(10, Column) = CDbl(ChkVal(Period)).ToString("0.00")
-            wcWar.gridlist.TextMatrix(11, Column) = Format(CDbl(ChkVal(DividentYield)), "0.00")
-            wcWar.gridlist.TextMatrix(12, Column) = Format(CDbl(ChkVal(RiskFreeRate)), "0.00")
-            wcWar.gridlist.TextMatrix(13, Column) = Trading
-            wcWar.gridlist.TextMatrix(14, Column) = Format(CDbl(Volatility), "#,##0.00") & "%"
-            wcWar.gridlist.TextMatrix(15, Column) = BlackScholes
+            wcWar.gridlist.TextMatrix(ColumnIndex.ConversionRatio, Column) = FormatNumber(ConversionRatio, 4, , , )
+            wcWar.gridlist.TextMatrix(ColumnIndex.ExcercisePrice, Column) = ExcercisePrice
+            wcWar.gridlist.TextMatrix(ColumnIndex.Period, Column) = CDbl(ChkVal(Period)).ToString("0.00")
+            wcWar.gridlist.TextMatrix(ColumnIndex.DividentYield, Column) = Format(CDbl(ChkVal(DividentYield)), "0.00")
+            wcWar.gridlist.TextMatrix(ColumnIndex.RiskFreeRate, Column) = Format(CDbl(ChkVal(RiskFreeRate)), "0.00")
+            wcWar.gridlist.TextMatrix(ColumnIndex.Trading, Column) = Trading
+            wcWar.gridlist.TextMatrix(ColumnIndex.Volatility, Column) = Format(CDbl(Volatility), "#,##0.00") & "%"
+            wcWar.gridlist.TextMatrix(ColumnIndex.BlackScholes, Column) = BlackScholes
 
-            wcWar.gridlist.TextMatrix(16, Column) = Format(CDbl(AllInPremium), "#,##0.00")
-            wcWar.gridlist.TextMatrix(17, Column) = Format(CDbl(PremiumOnBS), "#,##0.00")
-            wcWar.gridlist.TextMatrix(18, Column) = Format(CDbl(ChkVal(GearingRatio)), "0.00")
-            wcWar.gridlist.TextMatrix(19, Column) = Format(CDbl(Delta), "#,##0.0000")
-            wcWar.gridlist.TextMatrix(20, Column) = Format(CDbl(DeltaElasticity), "#,##0.0000")
+            wcWar.gridlist.TextMatrix(ColumnIndex.AllInPremium, Column) = Format(CDbl(AllInPremium), "#,##0.00")
+            wcWar.gridlist.TextMatrix(ColumnIndex.PremiumOnBS, Column) = Format(CDbl(PremiumOnBS), "#,##0.00")
+            wcWar.gridlist.TextMatrix(ColumnIndex.GearingRatio, Column) = Format(CDbl(ChkVal(GearingRatio)), "0.00")
+            wcWar.gridlist.TextMatrix(ColumnIndex.Delta, Column) = Format(CDbl(Delta), "#,##0.0000")
+            wcWar.gridlist.TextMatrix(ColumnIndex.DeltaElasticity, Column) = Format(CDbl(DeltaElasticity), "#,##0.0000")
             RefreshVolume(wcWar)
 
-            wcWar.gridlist.TextMatrix(22, Column) = CDbl(ChkVal(NoWarrant)).ToString("#,##0")
+            wcWar.gridlist.TextMatrix(ColumnIndex.NoWarrant, Column) = CDbl(ChkVal(NoWarrant)).ToString("#,##0")
             ' A positive difference is shown as "(D)", and zero or a negative one as "(P)". Only
             ' the absolute value is printed.
             If DiscountPremium > 0.0 Then
-                wcWar.gridlist.TextMatrix(23, Column) = "(D) " & FormatNumber(Math.Abs(DiscountPremium), 2, , , )
+                wcWar.gridlist.TextMatrix(ColumnIndex.DiscountPremium, Column) = "(D) " & FormatNumber(Math.Abs(DiscountPremium), 2, , , )
             Else
-                wcWar.gridlist.TextMatrix(23, Column) = "(P) " & FormatNumber(Math.Abs(DiscountPremium), 2, , , )
+                wcWar.gridlist.TextMatrix(ColumnIndex.DiscountPremium, Column) = "(P) " & FormatNumber(Math.Abs(DiscountPremium), 2, , , )
             End If
 
-            wcWar.gridlist.TextMatrix(25, Column) = InOutMoney
-            wcWar.gridlist.TextMatrix(24, Column) = FormatNumber(Math.Abs(PerDiscountPremium), 2, , , )
+            wcWar.gridlist.TextMatrix(ColumnIndex.InOutMoney, Column) = InOutMoney
+            wcWar.gridlist.TextMatrix(ColumnIndex.PerDiscountPremium, Column) = FormatNumber(Math.Abs(PerDiscountPremium), 2, , , )
             wcWar.SetFontColor(Column)
             wcWar.SetNormalColor(Column)
             wcWar.SetDatetimeColor(Column)
@@ -831,10 +831,10 @@ Public Class Warrant
             If Turnover <> "" Then
                 If oWar.DisplayVolume = True Then
                     strVol = ChkVal(Turnover)
-                    oWar.gridlist.TextMatrix(21, Column) = CDbl(strVol).ToString("#,##0")
+                    oWar.gridlist.TextMatrix(ColumnIndex.Turnover, Column) = CDbl(strVol).ToString("#,##0")
                 Else
                     strVol = ChkVal(Turnover) * BoardLot
-                    oWar.gridlist.TextMatrix(21, Column) = CDbl(strVol).ToString("#,##0")
+                    oWar.gridlist.TextMatrix(ColumnIndex.Turnover, Column) = CDbl(strVol).ToString("#,##0")
                 End If
             End If
 

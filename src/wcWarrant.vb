@@ -683,8 +683,8 @@ Public Class wcWarrant
             gridlist.BackColor = m_BgColor
             PictureBox1.BackColor = m_BgColor
             For i As Integer = 2 To oPages.ActivePage.Warrants.Count + 1
-                gridlist.BackColorMatrix(4, i) = m_BgColor
-                gridlist.BackColorMatrix(6, i) = m_BgColor
+                gridlist.BackColorMatrix(ColumnIndex.LastPrice, i) = m_BgColor
+                gridlist.BackColorMatrix(ColumnIndex.LastStkPrice, i) = m_BgColor
 
             Next
         Catch ex As Exception
@@ -791,18 +791,18 @@ Public Class wcWarrant
     Sub SetNormalColor(ByVal Col As Integer)
         Try
 
-            gridlist.ForeColorMatrix(8, Col) = m_NormalColor
-            gridlist.ForeColorMatrix(9, Col) = m_NormalColor
-            gridlist.ForeColorMatrix(11, Col) = m_NormalColor
-            gridlist.ForeColorMatrix(12, Col) = m_NormalColor
-            gridlist.ForeColorMatrix(13, Col) = m_NormalColor
-            gridlist.ForeColorMatrix(14, Col) = m_NormalColor
-            gridlist.ForeColorMatrix(15, Col) = m_NormalColor
-            gridlist.ForeColorMatrix(16, Col) = m_NormalColor
-            gridlist.ForeColorMatrix(17, Col) = m_NormalColor
-            gridlist.ForeColorMatrix(18, Col) = m_NormalColor
-            gridlist.ForeColorMatrix(19, Col) = m_NormalColor
-            gridlist.ForeColorMatrix(20, Col) = m_NormalColor
+            gridlist.ForeColorMatrix(ColumnIndex.ConversionRatio, Col) = m_NormalColor
+            gridlist.ForeColorMatrix(ColumnIndex.ExcercisePrice, Col) = m_NormalColor
+            gridlist.ForeColorMatrix(ColumnIndex.DividentYield, Col) = m_NormalColor
+            gridlist.ForeColorMatrix(ColumnIndex.RiskFreeRate, Col) = m_NormalColor
+            gridlist.ForeColorMatrix(ColumnIndex.Trading, Col) = m_NormalColor
+            gridlist.ForeColorMatrix(ColumnIndex.Volatility, Col) = m_NormalColor
+            gridlist.ForeColorMatrix(ColumnIndex.BlackScholes, Col) = m_NormalColor
+            gridlist.ForeColorMatrix(ColumnIndex.AllInPremium, Col) = m_NormalColor
+            gridlist.ForeColorMatrix(ColumnIndex.PremiumOnBS, Col) = m_NormalColor
+            gridlist.ForeColorMatrix(ColumnIndex.GearingRatio, Col) = m_NormalColor
+            gridlist.ForeColorMatrix(ColumnIndex.Delta, Col) = m_NormalColor
+            gridlist.ForeColorMatrix(ColumnIndex.DeltaElasticity, Col) = m_NormalColor
 
         Catch ex As Exception
             Call DetectErrorMsg(System.Reflection.MethodInfo.GetCurrentMethod.DeclaringType.ToString & ", " & System.Reflection.MethodInfo.GetCurrentMethod.ToString, ex)
@@ -812,24 +812,24 @@ Public Class wcWarrant
     Sub SetDatetimeColor(ByVal Col As Integer)
         Try
 
-            gridlist.ForeColorMatrix(2, Col) = m_DateTimeColor
-            gridlist.ForeColorMatrix(7, Col) = m_DateTimeColor
-            gridlist.ForeColorMatrix(10, Col) = m_DateTimeColor
+            gridlist.ForeColorMatrix(ColumnIndex.LastUpdate, Col) = m_DateTimeColor
+            gridlist.ForeColorMatrix(ColumnIndex.ExpirationDate, Col) = m_DateTimeColor
+            gridlist.ForeColorMatrix(ColumnIndex.Period, Col) = m_DateTimeColor
         Catch ex As Exception
             Call DetectErrorMsg(System.Reflection.MethodInfo.GetCurrentMethod.DeclaringType.ToString & ", " & System.Reflection.MethodInfo.GetCurrentMethod.ToString, ex)
         End Try
     End Sub
     Sub SetPrevColor(ByVal Col As Integer)
         Try
-            gridlist.ForeColorMatrix(3, Col) = m_PrevColor
+            gridlist.ForeColorMatrix(ColumnIndex.ClosePrice, Col) = m_PrevColor
         Catch ex As Exception
             Call DetectErrorMsg(System.Reflection.MethodInfo.GetCurrentMethod.DeclaringType.ToString & ", " & System.Reflection.MethodInfo.GetCurrentMethod.ToString, ex)
         End Try
     End Sub
     Public Sub SetVolumeColor(ByVal Col As Integer)
         Try
-            gridlist.ForeColorMatrix(21, Col) = m_VolumeColor
-            gridlist.ForeColorMatrix(22, Col) = m_VolumeColor
+            gridlist.ForeColorMatrix(ColumnIndex.Turnover, Col) = m_VolumeColor
+            gridlist.ForeColorMatrix(ColumnIndex.NoWarrant, Col) = m_VolumeColor
 
         Catch ex As Exception
             Call DetectErrorMsg(System.Reflection.MethodInfo.GetCurrentMethod.DeclaringType.ToString & ", " & System.Reflection.MethodInfo.GetCurrentMethod.ToString, ex)
@@ -845,11 +845,11 @@ Public Class wcWarrant
         Dim strl4 As String = "0.00"
         Try
 
-            If gridlist.TextMatrix(1, Col) = "" Or gridlist.TextMatrix(1, Col) = "Enter" Then 'clear no need to check
+            If gridlist.TextMatrix(ColumnIndex.Share, Col) = "" Or gridlist.TextMatrix(ColumnIndex.Share, Col) = "Enter" Then 'clear no need to check
                 Exit Sub
             End If
             'lastprice = Stkprice
-            strl2 = gridlist.TextMatrix(4, Col)
+            strl2 = gridlist.TextMatrix(ColumnIndex.LastPrice, Col)
             ' An empty cell counts as 0.00, so CDbl does not throw and the no-change colour is
             ' chosen.
             If strl2 = "" Then
@@ -859,43 +859,43 @@ Public Class wcWarrant
             ' colour. Otherwise, reaching the ceiling or floor takes priority over the sign of
             ' Chg.
             If CDbl(strl2) = 0 Then
-                gridlist.ForeColorMatrix(4, Col) = m_NoChgColor
+                gridlist.ForeColorMatrix(ColumnIndex.LastPrice, Col) = m_NoChgColor
             ElseIf CDbl(strl2) = CDbl(oPages.ActivePage.Warrants(Col - 2).Ceiling) Then
-                gridlist.ForeColorMatrix(4, Col) = m_CeilingColor
+                gridlist.ForeColorMatrix(ColumnIndex.LastPrice, Col) = m_CeilingColor
             ElseIf CDbl(strl2) = CDbl(oPages.ActivePage.Warrants(Col - 2).Floor) Then
-                gridlist.ForeColorMatrix(4, Col) = m_FloorColor
+                gridlist.ForeColorMatrix(ColumnIndex.LastPrice, Col) = m_FloorColor
             ElseIf IsNumeric(oPages.ActivePage.Warrants(Col - 2).Prev) AndAlso CDbl(oPages.ActivePage.Warrants(Col - 2).Prev) = 0 Then
-                gridlist.ForeColorMatrix(4, Col) = m_NoChgColor
+                gridlist.ForeColorMatrix(ColumnIndex.LastPrice, Col) = m_NoChgColor
             Else
-                gridlist.ForeColorMatrix(4, Col) = GetCompareColor(0, oPages.ActivePage.Warrants(Col - 2).Chg)
+                gridlist.ForeColorMatrix(ColumnIndex.LastPrice, Col) = GetCompareColor(0, oPages.ActivePage.Warrants(Col - 2).Chg)
             End If
 
             'PerCentchg = Net change
-            gridlist.ForeColorMatrix(5, Col) = GetCompareColor(0, oPages.ActivePage.Warrants(Col - 2).PerCentChange)
+            gridlist.ForeColorMatrix(ColumnIndex.PerCentChange, Col) = GetCompareColor(0, oPages.ActivePage.Warrants(Col - 2).PerCentChange)
 
             ' The symbol header takes the colour just chosen for the last price, so this line must
             ' follow the row 4 block.
-            gridlist.ForeColorMatrix(1, Col) = gridlist.ForeColorMatrix(4, Col)
+            gridlist.ForeColorMatrix(ColumnIndex.Share, Col) = gridlist.ForeColorMatrix(ColumnIndex.LastPrice, Col)
 
 
             'stockprice = underlaying
-            strl4 = gridlist.TextMatrix(6, Col)
+            strl4 = gridlist.TextMatrix(ColumnIndex.LastStkPrice, Col)
             If strl4 = "" Then
                 strl4 = "0.00"
             End If
             If CDbl(strl4) = CDbl(oPages.ActivePage.Warrants(Col - 2).StkCeiling) Then
-                gridlist.ForeColorMatrix(6, Col) = m_CeilingColor
+                gridlist.ForeColorMatrix(ColumnIndex.LastStkPrice, Col) = m_CeilingColor
             ElseIf CDbl(strl4) = CDbl(oPages.ActivePage.Warrants(Col - 2).StkFloor) Then
-                gridlist.ForeColorMatrix(6, Col) = m_FloorColor
+                gridlist.ForeColorMatrix(ColumnIndex.LastStkPrice, Col) = m_FloorColor
             Else
-                gridlist.ForeColorMatrix(6, Col) = GetCompareColor(0, oPages.ActivePage.Warrants(Col - 2).StkChg)
+                gridlist.ForeColorMatrix(ColumnIndex.LastStkPrice, Col) = GetCompareColor(0, oPages.ActivePage.Warrants(Col - 2).StkChg)
             End If
 
             ' Rows 23 to 25 are coloured by comparing their values, rounded to two decimals, with
             ' 0 through GetCompareColor.
-            gridlist.ForeColorMatrix(23, Col) = GetCompareColor(0, FormatNumber(oPages.ActivePage.Warrants(Col - 2).DiscountPremium, 2, True))
-            gridlist.ForeColorMatrix(25, Col) = GetCompareColor(0, Format(CDbl(oPages.ActivePage.Warrants(Col - 2).InOutMoney), "0.00"))
-            gridlist.ForeColorMatrix(24, Col) = GetCompareColor(0, FormatNumber(oPages.ActivePage.Warrants(Col - 2).PerDiscountPremium, 2, True))
+            gridlist.ForeColorMatrix(ColumnIndex.DiscountPremium, Col) = GetCompareColor(0, FormatNumber(oPages.ActivePage.Warrants(Col - 2).DiscountPremium, 2, True))
+            gridlist.ForeColorMatrix(ColumnIndex.InOutMoney, Col) = GetCompareColor(0, Format(CDbl(oPages.ActivePage.Warrants(Col - 2).InOutMoney), "0.00"))
+            gridlist.ForeColorMatrix(ColumnIndex.PerDiscountPremium, Col) = GetCompareColor(0, FormatNumber(oPages.ActivePage.Warrants(Col - 2).PerDiscountPremium, 2, True))
 
         Catch ex As Exception
             Call DetectErrorMsg(System.Reflection.MethodInfo.GetCurrentMethod.DeclaringType.ToString & ", " & System.Reflection.MethodInfo.GetCurrentMethod.ToString, ex)
@@ -951,9 +951,9 @@ Public Class wcWarrant
 
                 oPages.ActiveWarrant = oPages.ActivePage.Warrants(i - 2)
 
-                If Not gridlist.TextMatrix(1, i) = "" And Not gridlist.TextMatrix(1, i) = "Enter" Then
+                If Not gridlist.TextMatrix(ColumnIndex.Share, i) = "" And Not gridlist.TextMatrix(ColumnIndex.Share, i) = "Enter" Then
 
-                    For j As Single = 1 To 25
+                    For j As Single = ColumnIndex.Share To ColumnIndex.InOutMoney
                         gridlist.TextMatrix(j, i) = ""
                     Next
                     FlagMouseWheel = False
@@ -975,9 +975,9 @@ Public Class wcWarrant
         Try
             For i As Integer = 2 To oPages.ListOfWarrants(0).Warrants.Count + 1
 
-                If gridlist.TextMatrix(1, i) = "" Then
-                    gridlist.TextMatrix(1, i) = "Enter"
-                    gridlist.ForeColorMatrix(1, i) = m_NoChgColor
+                If gridlist.TextMatrix(ColumnIndex.Share, i) = "" Then
+                    gridlist.TextMatrix(ColumnIndex.Share, i) = "Enter"
+                    gridlist.ForeColorMatrix(ColumnIndex.Share, i) = m_NoChgColor
                 End If
             Next
         Catch ex As Exception
@@ -991,10 +991,10 @@ Public Class wcWarrant
     ''' </summary>
     Private Sub ClearGridlist(ByVal Col As Integer)
         Try
-            If Not gridlist.TextMatrix(1, Col) = "" And Not gridlist.TextMatrix(1, Col) = "Enter" Then
+            If Not gridlist.TextMatrix(ColumnIndex.Share, Col) = "" And Not gridlist.TextMatrix(ColumnIndex.Share, Col) = "Enter" Then
 
                 oPages.ActiveWarrant = oPages.ActivePage.Warrants(Col - 2)
-                For i As Single = 1 To 25
+                For i As Single = ColumnIndex.Share To ColumnIndex.InOutMoney
                     gridlist.TextMatrix(i, Col) = ""
 
                 Next
@@ -1039,7 +1039,7 @@ Public Class wcWarrant
 
             ' Header colours are reset on the old page's columns before the switch.
             For i As Integer = 2 To oPages.ActivePage.Warrants.Count + 1
-                gridlist.ForeColorMatrix(1, i) = m_NormalColor
+                gridlist.ForeColorMatrix(ColumnIndex.Share, i) = m_NormalColor
             Next
             oPages.ActivePage = oPages.ListOfWarrants(Page)
 
@@ -1102,11 +1102,11 @@ Public Class wcWarrant
                 gridlist.AutoScrollBar = True
                 gridlist.CanSwapColumn = False
 
-                ' The grid has a fixed 25 rows, one per metric, and these row numbers are
-                ' hard-coded across the class: 1 symbol, 4 last price, 6 underlying price, and 11
-                ' to 13 the user inputs. Adding or moving a row means updating every TextMatrix,
-                ' ForeColorMatrix and MouseUp reference to it.
-                For intRow = 1 To 25
+                ' The grid has a fixed 25 rows, one per metric, numbered by ColumnIndex from Share
+                ' (1, the symbol) to InOutMoney (25): LastPrice 4, LastStkPrice 6 (the underlying
+                ' price), and DividentYield to Trading (11 to 13) the user inputs. Adding or moving
+                ' a row means a change to ColumnIndex and to the labels below.
+                For intRow = ColumnIndex.Share To ColumnIndex.InOutMoney
 
                     gridlist.AddItem("")
 
@@ -1117,7 +1117,7 @@ Public Class wcWarrant
                     For intColumn = 2 To intPage
                         gridlist.TextAlignMatrix(intRow, intColumn) = TorneRel.Libraries.StockGridView.StockGridList.TextAlign.MiddleCenter
                     Next
-                    If intRow = 1 Then
+                    If intRow = ColumnIndex.Share Then
                         gridlist.TextMatrix(intRow, 1) = "Symbol"
                         For intColumn = 2 To intPage
                             gridlist.TextMatrix(intRow, intColumn) = ""
@@ -1128,152 +1128,152 @@ Public Class wcWarrant
                             gridlist.FontBoldMatrix(intRow, intColumn) = True
                             gridlist.TextMatrix(intRow, intColumn) = "Enter"
                         Next
-                    ElseIf intRow = 2 Then
+                    ElseIf intRow = ColumnIndex.LastUpdate Then
                         gridlist.TextMatrix(intRow, 1) = "Last Updated"
                         For intColumn = 2 To intPage
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
                         Next
-                    ElseIf intRow = 3 Then
+                    ElseIf intRow = ColumnIndex.ClosePrice Then
                         gridlist.TextMatrix(intRow, 1) = "Prev"
                         For intColumn = 2 To intPage
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
                         Next
 
-                    ElseIf intRow = 4 Then
+                    ElseIf intRow = ColumnIndex.LastPrice Then
                         gridlist.TextMatrix(intRow, 1) = "Last"
                         For intColumn = 2 To intPage
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
                         Next
 
-                    ElseIf intRow = 5 Then
+                    ElseIf intRow = ColumnIndex.PerCentChange Then
                         gridlist.TextMatrix(intRow, 1) = "%Chg"
                         For intColumn = 2 To intPage
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
                         Next
-                    ElseIf intRow = 6 Then
+                    ElseIf intRow = ColumnIndex.LastStkPrice Then
                         gridlist.TextMatrix(intRow, 1) = "Last Stk Price"
                         For intColumn = 2 To intPage
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
                         Next
-                    ElseIf intRow = 7 Then
+                    ElseIf intRow = ColumnIndex.ExpirationDate Then
                         gridlist.TextMatrix(intRow, 1) = "Expiration Date"
                         For intColumn = 2 To intPage
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
                         Next
-                    ElseIf intRow = 8 Then
+                    ElseIf intRow = ColumnIndex.ConversionRatio Then
                         gridlist.TextMatrix(intRow, 1) = "Conversion Ratio (1:x)"
                         For intColumn = 2 To intPage
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
                         Next
-                    ElseIf intRow = 9 Then
+                    ElseIf intRow = ColumnIndex.ExcercisePrice Then
                         gridlist.TextMatrix(intRow, 1) = "Excercise Price"
                         For intColumn = 2 To intPage
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
                         Next
-                    ElseIf intRow = 10 Then
+                    ElseIf intRow = ColumnIndex.Period Then
                         gridlist.TextMatrix(intRow, 1) = "Period (Years)"
                         For intColumn = 2 To intPage
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
                         Next
 
-                    ElseIf intRow = 11 Then
+                    ElseIf intRow = ColumnIndex.DividentYield Then
                         gridlist.TextMatrix(intRow, 1) = "*Dividend Yield (%)"
                         For intColumn = 2 To intPage
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.BackColorMatrix(intRow, intColumn) = System.Drawing.ColorTranslator.FromHtml("#808080")
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
                         Next
-                    ElseIf intRow = 12 Then
+                    ElseIf intRow = ColumnIndex.RiskFreeRate Then
                         gridlist.TextMatrix(intRow, 1) = "*Risk Free Rate (%)"
                         For intColumn = 2 To intPage
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.BackColorMatrix(intRow, intColumn) = System.Drawing.ColorTranslator.FromHtml("#808080")
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
                         Next
-                    ElseIf intRow = 13 Then
+                    ElseIf intRow = ColumnIndex.Trading Then
                         gridlist.TextMatrix(intRow, 1) = "*Trading (Days)"
                         For intColumn = 2 To intPage
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.BackColorMatrix(intRow, intColumn) = System.Drawing.ColorTranslator.FromHtml("#808080")
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
                         Next
-                    ElseIf intRow = 14 Then
+                    ElseIf intRow = ColumnIndex.Volatility Then
                         gridlist.TextMatrix(intRow, 1) = "Volatility"
                         For intColumn = 2 To intPage
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
                         Next
-                    ElseIf intRow = 15 Then
+                    ElseIf intRow = ColumnIndex.BlackScholes Then
                         gridlist.TextMatrix(intRow, 1) = "BlackScholes (BS)"
                         For intColumn = 2 To intPage
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
                         Next
-                    ElseIf intRow = 16 Then
+                    ElseIf intRow = ColumnIndex.AllInPremium Then
                         gridlist.TextMatrix(intRow, 1) = "All in Premium (%)"
                         For intColumn = 2 To intPage
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
                         Next
-                    ElseIf intRow = 17 Then
+                    ElseIf intRow = ColumnIndex.PremiumOnBS Then
                         gridlist.TextMatrix(intRow, 1) = "Premium on BS (%)"
                         For intColumn = 2 To intPage
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
                         Next
-                    ElseIf intRow = 18 Then
+                    ElseIf intRow = ColumnIndex.GearingRatio Then
                         gridlist.TextMatrix(intRow, 1) = "Gearing Ratio"
                         For intColumn = 2 To intPage
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
                         Next
-                    ElseIf intRow = 19 Then
+                    ElseIf intRow = ColumnIndex.Delta Then
                         gridlist.TextMatrix(intRow, 1) = "Delta"
                         For intColumn = 2 To intPage
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
                         Next
-                    ElseIf intRow = 20 Then
+                    ElseIf intRow = ColumnIndex.DeltaElasticity Then
                         gridlist.TextMatrix(intRow, 1) = "Delta Elasticity"
                         For intColumn = 2 To intPage
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
                         Next
-                    ElseIf intRow = 21 Then
+                    ElseIf intRow = ColumnIndex.Turnover Then
                         gridlist.TextMatrix(intRow, 1) = "Turnover (Units)"
                         For intColumn = 2 To intPage
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
                         Next
-                    ElseIf intRow = 22 Then
+                    ElseIf intRow = ColumnIndex.NoWarrant Then
                         gridlist.TextMatrix(intRow, 1) = "No.Warrant (Units)"
                         For intColumn = 2 To intPage
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
                         Next
-                    ElseIf intRow = 23 Then
+                    ElseIf intRow = ColumnIndex.DiscountPremium Then
                         gridlist.TextMatrix(intRow, 1) = "Discount(D)/Premium(P)"
                         For intColumn = 2 To intPage
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
                         Next
-                    ElseIf intRow = 24 Then
+                    ElseIf intRow = ColumnIndex.PerDiscountPremium Then
                         gridlist.TextMatrix(intRow, 1) = "   % Discount(D)/Premium(P)"
                         For intColumn = 2 To intPage
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
 
                         Next
-                    ElseIf intRow = 25 Then
+                    ElseIf intRow = ColumnIndex.InOutMoney Then
                         gridlist.TextMatrix(intRow, 1) = "In/Out Money"
                         For intColumn = 2 To intPage
                             gridlist.TextMatrix(intRow, intColumn) = ""
@@ -1297,7 +1297,7 @@ Public Class wcWarrant
                 initialAutoComplete()
 
                 For i As Integer = 2 To oPages.ActivePage.Warrants.Count + 1
-                    gridlist.ForeColorMatrix(1, i) = m_NoChgColor
+                    gridlist.ForeColorMatrix(ColumnIndex.Share, i) = m_NoChgColor
                 Next
 
                 SetGridColor()
@@ -1397,7 +1397,7 @@ Public Class wcWarrant
     Private Sub SetSubHeaderBgColor()
         For i As Integer = 1 To gridlist.Rows
 
-            If Not i = 1 And Not i = 11 And Not i = 12 And Not i = 13 Then Continue For
+            If Not i = ColumnIndex.Share And Not i = ColumnIndex.DividentYield And Not i = ColumnIndex.RiskFreeRate And Not i = ColumnIndex.Trading Then Continue For
             For j As Integer = 2 To oPages.ActivePage.Warrants.Count + 1
                 RefreshBgColor(i, j, m_SubHeaderBgColor)
             Next
@@ -1412,8 +1412,8 @@ Public Class wcWarrant
             ListOfSymbols.Clear()
             For nR As Single = 2 To oPages.ActivePage.Warrants.Count + 1
                 oPages.ActiveWarrant = oPages.ActivePage.Warrants(nR - 2)
-                If Not gridlist.TextMatrix(1, nR) = "" AndAlso Not gridlist.TextMatrix(1, nR) = "Enter" Then
-                    For nc As Single = 1 To 25
+                If Not gridlist.TextMatrix(ColumnIndex.Share, nR) = "" AndAlso Not gridlist.TextMatrix(ColumnIndex.Share, nR) = "Enter" Then
+                    For nc As Single = ColumnIndex.Share To ColumnIndex.InOutMoney
                         gridlist.TextMatrix(nc, nR) = ""
                     Next
                     FlagMouseWheel = False
@@ -1661,7 +1661,7 @@ Public Class wcWarrant
 
                 Row = gridlist.RowSel
                 Col = gridlist.ColSel
-                Columncellstring = gridlist.TextMatrix(1, Col)
+                Columncellstring = gridlist.TextMatrix(ColumnIndex.Share, Col)
                 If Not Columncellstring = "" Then
                     If Columncellstring = "Enter" Then Exit Sub
                     If Col > 1 Then
@@ -1698,11 +1698,11 @@ Public Class wcWarrant
                 Row = gridlist.RowSel
                 Col = gridlist.ColSel
                 If Col > 1 Then
-                    RaiseEvent OpenWith(gridlist.TextMatrix(1, Col))
+                    RaiseEvent OpenWith(gridlist.TextMatrix(ColumnIndex.Share, Col))
                 Else
                     RaiseEvent OpenWith("")
                 End If
-                If Col >= 2 AndAlso Row = 1 Then   ' Drag Symbol
+                If Col >= 2 AndAlso Row = ColumnIndex.Share Then   ' Drag Symbol
                     If Not gridlist Is Nothing AndAlso Not gridlist.TextMatrix(Row, Col) = "" AndAlso Not gridlist.TextMatrix(Row, Col) = "Enter" Then
                         RaiseEvent Drag(gridlist.TextMatrix(Row, Col), gridlist.ForeColorMatrix(Row, Col))
 
@@ -1746,11 +1746,11 @@ Public Class wcWarrant
                 oPages.ActiveWarrant.Column = gridlist.ColSel
                 For j As Integer = 2 To oPages.ActivePage.Warrants.Count + 3
 
-                    If gridlist.ColSel = j And (Row = 1 Or Row = 11 Or Row = 12 Or Row = 13) Then
+                    If gridlist.ColSel = j And (Row = ColumnIndex.Share Or Row = ColumnIndex.DividentYield Or Row = ColumnIndex.RiskFreeRate Or Row = ColumnIndex.Trading) Then
                         Left = gridlist.GetCellLeft(Row, oPages.ActiveWarrant.Column)
                         Top = gridlist.GetCellTop(Row, oPages.ActiveWarrant.Column)
 
-                        If Row = 1 Then
+                        If Row = ColumnIndex.Share Then
                             Dim strl1 As String = oPages.ActiveWarrant.Share
                             If strl1 = "" Then
                                 ComboBox_AutoComplete.Text = ""
@@ -1768,9 +1768,9 @@ Public Class wcWarrant
                             FlagKeyDown = False
                             Exit Sub
 
-                        ElseIf Row = 11 Then
+                        ElseIf Row = ColumnIndex.DividentYield Then
 
-                            If Not gridlist.TextMatrix(1, oPages.ActiveWarrant.Column) = "" AndAlso Not gridlist.TextMatrix(1, oPages.ActiveWarrant.Column) = "Enter" Then
+                            If Not gridlist.TextMatrix(ColumnIndex.Share, oPages.ActiveWarrant.Column) = "" AndAlso Not gridlist.TextMatrix(ColumnIndex.Share, oPages.ActiveWarrant.Column) = "Enter" Then
                                 Dim strl1 As String = gridlist.TextMatrix(Row, oPages.ActiveWarrant.Column)
                                 If strl1 = "" Then
                                     TextBox_Dividend.Text = ""
@@ -1789,9 +1789,9 @@ Public Class wcWarrant
                                 Exit Sub
                             End If
 
-                        ElseIf Row = 12 Then
+                        ElseIf Row = ColumnIndex.RiskFreeRate Then
 
-                            If Not gridlist.TextMatrix(1, oPages.ActiveWarrant.Column) = "" AndAlso Not gridlist.TextMatrix(1, oPages.ActiveWarrant.Column) = "Enter" Then
+                            If Not gridlist.TextMatrix(ColumnIndex.Share, oPages.ActiveWarrant.Column) = "" AndAlso Not gridlist.TextMatrix(ColumnIndex.Share, oPages.ActiveWarrant.Column) = "Enter" Then
                                 Dim strl1 As String = gridlist.TextMatrix(Row, oPages.ActiveWarrant.Column)
                                 If strl1 = "" Then
                                     TextBox_RiskFreeRate.Text = ""
@@ -1809,9 +1809,9 @@ Public Class wcWarrant
 
                                 Exit Sub
                             End If
-                        ElseIf Row = 13 Then
+                        ElseIf Row = ColumnIndex.Trading Then
 
-                            If Not gridlist.TextMatrix(1, oPages.ActiveWarrant.Column) = "" AndAlso Not gridlist.TextMatrix(1, oPages.ActiveWarrant.Column) = "Enter" Then
+                            If Not gridlist.TextMatrix(ColumnIndex.Share, oPages.ActiveWarrant.Column) = "" AndAlso Not gridlist.TextMatrix(ColumnIndex.Share, oPages.ActiveWarrant.Column) = "Enter" Then
                                 ComboBox1.SelectionLength = 1
                                 ComboBox1.Text = gridlist.TextMatrix(Row, oPages.ActiveWarrant.Column)
                                 ComboBox1.Left = Left
@@ -2000,7 +2000,7 @@ Public Class wcWarrant
         Try
 
             If Not ComboBox_AutoComplete.Visible Then Exit Sub
-            If Not gridlist.TextMatrix(1, oPages.ActiveWarrant.Column) = ComboBox_AutoComplete.Text AndAlso m_AutoComplete = True AndAlso FlagMouseWheel = False AndAlso ComboBox_AutoComplete.Visible Then
+            If Not gridlist.TextMatrix(ColumnIndex.Share, oPages.ActiveWarrant.Column) = ComboBox_AutoComplete.Text AndAlso m_AutoComplete = True AndAlso FlagMouseWheel = False AndAlso ComboBox_AutoComplete.Visible Then
 
                 FlagKeyDown = True
                 Dim strEn As String = ComboBox_AutoComplete.Text.ToUpper
@@ -2070,7 +2070,7 @@ Public Class wcWarrant
             ClearGridlist(oPages.ActiveWarrant.Column)
             ' The symbol is written into the header before the reply arrives, so the column shows
             ' what is being loaded.
-            gridlist.TextMatrix(1, oPages.ActiveWarrant.Column) = Symbol
+            gridlist.TextMatrix(ColumnIndex.Share, oPages.ActiveWarrant.Column) = Symbol
 
             If Loaded = True Then
                 PictureBox1.Refresh()
@@ -2441,7 +2441,7 @@ Public Class wcWarrant
             If FlagGetWs = False Then Exit Sub
 
             RaiseEvent MouseLeaveColumn(False)
-            If Row = 4 AndAlso Col > 1 Then
+            If Row = ColumnIndex.LastPrice AndAlso Col > 1 Then
 
                 If Not gridlist.TextMatrix(Row, Col) = "" AndAlso Not gridlist.TextMatrix(Row, Col) = "Enter" Then
                     PictureBox1.Cursor = Cursors.Default
@@ -2500,7 +2500,7 @@ Public Class wcWarrant
             End If
             ' The last-price cell of a filled column shows a hand cursor. gridlist_MouseLeave
             ' restores the default cursor.
-            If Row = 4 AndAlso Col > 1 Then
+            If Row = ColumnIndex.LastPrice AndAlso Col > 1 Then
                 If Not gridlist.TextMatrix(Row, Col) = "" AndAlso Not gridlist.TextMatrix(Row, Col) = "Enter" Then
                     PictureBox1.Cursor = Cursors.Hand
                 End If
