@@ -82,7 +82,7 @@ Public Class frmExample
     Private Sub oWarrant_MouseOverColumn(ByVal strColumn As String) Handles oWarrant.MouseOverColumn
         Report("MouseOverColumn", strColumn)
     End Sub
-    Private Sub oWarrant_MouseLeaveColumn(ByVal bTooltimActive As Boolean) Handles oWarrant.MouseLeaveColumn
-        Report("MouseLeaveColumn", bTooltimActive)
+    Private Sub oWarrant_MouseLeaveColumn(ByVal bTooltipActive As Boolean) Handles oWarrant.MouseLeaveColumn
+        Report("MouseLeaveColumn", bTooltipActive)
     End Sub
 End Class

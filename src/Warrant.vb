@@ -563,21 +563,21 @@ Public Class Warrant
             Else
                 Dim sfrmTime As String = "yyyy-MM-dd HH:mm:ss"
                 Dim dtParseDate As New DateTime
-                Dim oitem = wcWar.DateNow
+                Dim strDateNow = wcWar.DateNow
                 Dim sGetformatTime As String = ""
 
                 ' A value containing both "-" and ":" is read as a full date-time. If
                 ' TryParseExact fails, DateNow is left unchanged.
-                If InStr(oitem, "-", CompareMethod.Text) > 0 AndAlso _
-                    InStr(oitem, ":", CompareMethod.Text) > 0 Then
+                If InStr(strDateNow, "-", CompareMethod.Text) > 0 AndAlso _
+                    InStr(strDateNow, ":", CompareMethod.Text) > 0 Then
                     sGetformatTime = "yyyy-MM-dd HH:mm:ss"
-                ElseIf InStr(oitem, "-", CompareMethod.Text) > 0 AndAlso _
-                       InStr(oitem, ":", CompareMethod.Text) = 0 Then
+                ElseIf InStr(strDateNow, "-", CompareMethod.Text) > 0 AndAlso _
+                       InStr(strDateNow, ":", CompareMethod.Text) = 0 Then
                     sGetformatTime = "yyyy-MM-dd"
                 Else
                     sGetformatTime = "HH:mm:ss"
                 End If
-                If DateTime.TryParseExact(oitem, sGetformatTime, _
+                If DateTime.TryParseExact(strDateNow, sGetformatTime, _
                     CultureInfo.InvariantCulture, DateTimeStyles.None, dtParseDate) Then
                     If sfrmTime <> "" Then
                         wcWar.DateNow = dtParseDate.ToString(sfrmTime, oGlobalCulture)

@@ -9,11 +9,11 @@ Public Class clsFlashActive
     Private oWc As wcWarrant
     Private oItem As Warrant
 
-    Public Sub New(ByRef wcWar As wcWarrant, ByRef Item As Warrant, ByVal Row_ As Integer, ByVal COl_ As Integer)
+    Public Sub New(ByRef wcWar As wcWarrant, ByRef Item As Warrant, ByVal Row_ As Integer, ByVal Col_ As Integer)
         Try
             oWc = wcWar
             Row = Row_
-            Col = COl_
+            Col = Col_
             oItem = Item
         Catch ex As Exception
             Throw New Exception

@@ -2,7 +2,7 @@ Imports System.Globalization
 
 Module mdlMain
     Public _booBudistDate As Boolean = False
-    Public frmMainAppRef As wcWarrant = Nothing
+    Public wcMainAppRef As wcWarrant = Nothing
     Public oGlobalCulture As New CultureInfo("en-GB")
 
     Public Function GetErrorLineNumber(ByVal oEx As Exception) As String
@@ -22,9 +22,9 @@ Module mdlMain
 
     Public Sub DetectErrorMsg(ByVal strMethodName As String, ByVal oEx As Exception)
         Try
-            ' Errors are silently dropped until frmMainAppRef is set.
-            If frmMainAppRef IsNot Nothing Then
-                frmMainAppRef.SendErrorMsgToMainApp(strMethodName, oEx.Message & ", " & GetErrorLineNumber(oEx))
+            ' Errors are silently dropped until wcMainAppRef is set.
+            If wcMainAppRef IsNot Nothing Then
+                wcMainAppRef.SendErrorMsgToMainApp(strMethodName, oEx.Message & ", " & GetErrorLineNumber(oEx))
             End If
         Catch ex As Exception
         End Try

@@ -58,7 +58,7 @@ Public Class wcWarrant
     Public Event LoadComplete(ByVal Symbol As String, ByVal TypeSymbol As String)
     Public Event OpenWith(ByVal Symbol As String)
     Public Event MouseOverColumn(ByVal strColumn As String)
-    Public Event MouseLeaveColumn(ByVal bTooltimActive As Boolean)
+    Public Event MouseLeaveColumn(ByVal bTooltipActive As Boolean)
 
     Dim m_TextBoxBgColor As System.Drawing.Color
     Dim m_TextBoxForeColor As System.Drawing.Color
@@ -481,7 +481,7 @@ Public Class wcWarrant
     ''' the exception is logged and the page is left part-filled. Nothing happens while a request is
     ''' outstanding or when every symbol is empty.
     ''' </summary>
-    Sub LoadSymbolList(ByVal _SymbolList As String, ByVal _Trding As String, ByVal _Dividend As String, ByVal _RiskFreeRate As String, ByVal _IdxPage As Integer)
+    Sub LoadSymbolList(ByVal _SymbolList As String, ByVal _Trading As String, ByVal _Dividend As String, ByVal _RiskFreeRate As String, ByVal _IdxPage As Integer)
         Try
 
             Dim strSymbolTemp As String = Replace(_SymbolList, ";", "")
@@ -489,7 +489,7 @@ Public Class wcWarrant
                 Dim strList As String = ""
 
                 Dim SymbolList() As String = Split(_SymbolList, ";")
-                Dim Trading() As String = Split(_Trding, ";")
+                Dim Trading() As String = Split(_Trading, ";")
                 Dim Dividend() As String = Split(_Dividend, ";")
                 Dim RiskFreeRate() As String = Split(_RiskFreeRate, ";")
 
@@ -498,7 +498,7 @@ Public Class wcWarrant
                 oPages.ActivePage = oPages.ListOfWarrants(_IdxPage)
                 ' Entries not yet reported (their reply failed) were trimmed below; new ones join
                 ' them after a '|'.
-                If Not arrRemoveSymbol = "" Then arrRemoveSymbol = arrRemoveSymbol & "|"
+                If Not strRemoveSymbol = "" Then strRemoveSymbol = strRemoveSymbol & "|"
                 For i As Integer = 0 To SymbolList.Length - 1
                     If CheckInAutoComplete(SymbolList(i)) = True Then
                         oPages.ActivePage.Warrants(i).Share = SymbolList(i)
@@ -516,11 +516,11 @@ Public Class wcWarrant
                         oPages.ActivePage.Warrants(i).RiskFreeRate = ""
                         strList = strList & ";;|"
                         ' A non-empty symbol not found in the autocomplete source is cleared here.
-                        ' It is remembered as 'page;slot' in arrRemoveSymbol, so that
+                        ' It is remembered as 'page;slot' in strRemoveSymbol, so that
                         ' WebServiceStart_ReturnValueCompleted can report it to the host as
                         ' emptied.
                         FlagRemove = True
-                        arrRemoveSymbol = arrRemoveSymbol & oPages.ListOfWarrants.IndexOf(oPages.ActivePage) & ";" & i & "|"
+                        strRemoveSymbol = strRemoveSymbol & oPages.ListOfWarrants.IndexOf(oPages.ActivePage) & ";" & i & "|"
                     Else
                         oPages.ActivePage.Warrants(i).Share = ""
                         oPages.ActivePage.Warrants(i).Trading = ""
@@ -538,8 +538,8 @@ Public Class wcWarrant
                 End If
 
                 WarrantSymbol = strList
-                If Not arrRemoveSymbol = "" Then
-                    arrRemoveSymbol = Mid(arrRemoveSymbol, 1, arrRemoveSymbol.Length - 1)
+                If Not strRemoveSymbol = "" Then
+                    strRemoveSymbol = Mid(strRemoveSymbol, 1, strRemoveSymbol.Length - 1)
                 End If
 
                 ' Before LoadControl has run, the request is only stored in WarrantSymbol.
@@ -675,8 +675,8 @@ Public Class wcWarrant
         End Try
     End Sub
 
-    Sub SendErrorToMain(ByVal Location As String, ByVal Excention As String)
-        RaiseEvent SendErrorMsg(Location, Excention)
+    Sub SendErrorToMain(ByVal Location As String, ByVal ErrorMsg As String)
+        RaiseEvent SendErrorMsg(Location, ErrorMsg)
     End Sub
     Sub SetBgcolor()
         Try
@@ -841,28 +841,28 @@ Public Class wcWarrant
     ''' Warrants(Col - 2). Columns with no symbol are skipped.
     ''' </summary>
     Public Sub SetFontColor(ByVal Col As Integer)
-        Dim strl2 As String = "0.00"
-        Dim strl4 As String = "0.00"
+        Dim strLastPrice As String = "0.00"
+        Dim strStkPrice As String = "0.00"
         Try
 
             If gridlist.TextMatrix(ColumnIndex.Share, Col) = "" Or gridlist.TextMatrix(ColumnIndex.Share, Col) = "Enter" Then 'clear no need to check
                 Exit Sub
             End If
             'lastprice = Stkprice
-            strl2 = gridlist.TextMatrix(ColumnIndex.LastPrice, Col)
+            strLastPrice = gridlist.TextMatrix(ColumnIndex.LastPrice, Col)
             ' An empty cell counts as 0.00, so CDbl does not throw and the no-change colour is
             ' chosen.
-            If strl2 = "" Then
-                strl2 = "0.00"
+            If strLastPrice = "" Then
+                strLastPrice = "0.00"
             End If
             ' Order matters here. A zero last price, or a previous close of 0, shows the no-change
             ' colour. Otherwise, reaching the ceiling or floor takes priority over the sign of
             ' Chg.
-            If CDbl(strl2) = 0 Then
+            If CDbl(strLastPrice) = 0 Then
                 gridlist.ForeColorMatrix(ColumnIndex.LastPrice, Col) = m_NoChgColor
-            ElseIf CDbl(strl2) = CDbl(oPages.ActivePage.Warrants(Col - 2).Ceiling) Then
+            ElseIf CDbl(strLastPrice) = CDbl(oPages.ActivePage.Warrants(Col - 2).Ceiling) Then
                 gridlist.ForeColorMatrix(ColumnIndex.LastPrice, Col) = m_CeilingColor
-            ElseIf CDbl(strl2) = CDbl(oPages.ActivePage.Warrants(Col - 2).Floor) Then
+            ElseIf CDbl(strLastPrice) = CDbl(oPages.ActivePage.Warrants(Col - 2).Floor) Then
                 gridlist.ForeColorMatrix(ColumnIndex.LastPrice, Col) = m_FloorColor
             ElseIf IsNumeric(oPages.ActivePage.Warrants(Col - 2).Prev) AndAlso CDbl(oPages.ActivePage.Warrants(Col - 2).Prev) = 0 Then
                 gridlist.ForeColorMatrix(ColumnIndex.LastPrice, Col) = m_NoChgColor
@@ -879,13 +879,13 @@ Public Class wcWarrant
 
 
             'stockprice = underlaying
-            strl4 = gridlist.TextMatrix(ColumnIndex.LastStkPrice, Col)
-            If strl4 = "" Then
-                strl4 = "0.00"
+            strStkPrice = gridlist.TextMatrix(ColumnIndex.LastStkPrice, Col)
+            If strStkPrice = "" Then
+                strStkPrice = "0.00"
             End If
-            If CDbl(strl4) = CDbl(oPages.ActivePage.Warrants(Col - 2).StkCeiling) Then
+            If CDbl(strStkPrice) = CDbl(oPages.ActivePage.Warrants(Col - 2).StkCeiling) Then
                 gridlist.ForeColorMatrix(ColumnIndex.LastStkPrice, Col) = m_CeilingColor
-            ElseIf CDbl(strl4) = CDbl(oPages.ActivePage.Warrants(Col - 2).StkFloor) Then
+            ElseIf CDbl(strStkPrice) = CDbl(oPages.ActivePage.Warrants(Col - 2).StkFloor) Then
                 gridlist.ForeColorMatrix(ColumnIndex.LastStkPrice, Col) = m_FloorColor
             Else
                 gridlist.ForeColorMatrix(ColumnIndex.LastStkPrice, Col) = GetCompareColor(0, oPages.ActivePage.Warrants(Col - 2).StkChg)
@@ -1080,17 +1080,17 @@ Public Class wcWarrant
             Dim intColumn As Byte = 0
             Try
 
-                Dim intPage As Integer = 0
-                intPage = oPages.ActivePage.Warrants.Count + 1
+                Dim intLastColumn As Integer = 0
+                intLastColumn = oPages.ActivePage.Warrants.Count + 1
                 ' Starting widths share the PictureBox width equally among the label column and
                 ' the warrant columns. For example, width 860 with 4 warrants gives 5 columns of
                 ' 172. ResizePictureBox replaces these widths after load.
-                gridlist.AddColumn("Share", Round((100 / intPage) * PictureBox1.Width / 100))
+                gridlist.AddColumn("Share", Round((100 / intLastColumn) * PictureBox1.Width / 100))
 
-                gridlist.InitialEditColumn("Share", Round((100 / intPage) * PictureBox1.Width / 100), -1)
-                For intColumn = 2 To intPage
-                    gridlist.AddColumn("Last" & intColumn, Round((100 / intPage) * PictureBox1.Width / 100))
-                    gridlist.InitialEditColumn("Last" & intColumn, Round((100 / intPage) * PictureBox1.Width / 100), -1)
+                gridlist.InitialEditColumn("Share", Round((100 / intLastColumn) * PictureBox1.Width / 100), -1)
+                For intColumn = 2 To intLastColumn
+                    gridlist.AddColumn("Last" & intColumn, Round((100 / intLastColumn) * PictureBox1.Width / 100))
+                    gridlist.InitialEditColumn("Last" & intColumn, Round((100 / intLastColumn) * PictureBox1.Width / 100), -1)
                 Next
 
                 gridlist.PictureBox = PictureBox1
@@ -1114,12 +1114,12 @@ Public Class wcWarrant
                     gridlist.TextAlignMatrix(intRow, 1) = TorneRel.Libraries.StockGridView.StockGridList.TextAlign.LeftCenter
                     gridlist.FontBoldMatrix(intRow, 1) = True
                     gridlist.ForeColorMatrix(intRow, 1) = Drawing.Color.Yellow
-                    For intColumn = 2 To intPage
+                    For intColumn = 2 To intLastColumn
                         gridlist.TextAlignMatrix(intRow, intColumn) = TorneRel.Libraries.StockGridView.StockGridList.TextAlign.MiddleCenter
                     Next
                     If intRow = ColumnIndex.Share Then
                         gridlist.TextMatrix(intRow, 1) = "Symbol"
-                        For intColumn = 2 To intPage
+                        For intColumn = 2 To intLastColumn
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             ' Row 1 and rows 11 to 13 get a grey background because they are the
                             ' cells MouseUp opens an editor on. SetSubHeaderBgColor later replaces
@@ -1130,152 +1130,152 @@ Public Class wcWarrant
                         Next
                     ElseIf intRow = ColumnIndex.LastUpdate Then
                         gridlist.TextMatrix(intRow, 1) = "Last Updated"
-                        For intColumn = 2 To intPage
+                        For intColumn = 2 To intLastColumn
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
                         Next
                     ElseIf intRow = ColumnIndex.ClosePrice Then
                         gridlist.TextMatrix(intRow, 1) = "Prev"
-                        For intColumn = 2 To intPage
+                        For intColumn = 2 To intLastColumn
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
                         Next
 
                     ElseIf intRow = ColumnIndex.LastPrice Then
                         gridlist.TextMatrix(intRow, 1) = "Last"
-                        For intColumn = 2 To intPage
+                        For intColumn = 2 To intLastColumn
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
                         Next
 
                     ElseIf intRow = ColumnIndex.PerCentChange Then
                         gridlist.TextMatrix(intRow, 1) = "%Chg"
-                        For intColumn = 2 To intPage
+                        For intColumn = 2 To intLastColumn
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
                         Next
                     ElseIf intRow = ColumnIndex.LastStkPrice Then
                         gridlist.TextMatrix(intRow, 1) = "Last Stk Price"
-                        For intColumn = 2 To intPage
+                        For intColumn = 2 To intLastColumn
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
                         Next
                     ElseIf intRow = ColumnIndex.ExpirationDate Then
                         gridlist.TextMatrix(intRow, 1) = "Expiration Date"
-                        For intColumn = 2 To intPage
+                        For intColumn = 2 To intLastColumn
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
                         Next
                     ElseIf intRow = ColumnIndex.ConversionRatio Then
                         gridlist.TextMatrix(intRow, 1) = "Conversion Ratio (1:x)"
-                        For intColumn = 2 To intPage
+                        For intColumn = 2 To intLastColumn
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
                         Next
                     ElseIf intRow = ColumnIndex.ExcercisePrice Then
                         gridlist.TextMatrix(intRow, 1) = "Excercise Price"
-                        For intColumn = 2 To intPage
+                        For intColumn = 2 To intLastColumn
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
                         Next
                     ElseIf intRow = ColumnIndex.Period Then
                         gridlist.TextMatrix(intRow, 1) = "Period (Years)"
-                        For intColumn = 2 To intPage
+                        For intColumn = 2 To intLastColumn
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
                         Next
 
                     ElseIf intRow = ColumnIndex.DividentYield Then
                         gridlist.TextMatrix(intRow, 1) = "*Dividend Yield (%)"
-                        For intColumn = 2 To intPage
+                        For intColumn = 2 To intLastColumn
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.BackColorMatrix(intRow, intColumn) = System.Drawing.ColorTranslator.FromHtml("#808080")
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
                         Next
                     ElseIf intRow = ColumnIndex.RiskFreeRate Then
                         gridlist.TextMatrix(intRow, 1) = "*Risk Free Rate (%)"
-                        For intColumn = 2 To intPage
+                        For intColumn = 2 To intLastColumn
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.BackColorMatrix(intRow, intColumn) = System.Drawing.ColorTranslator.FromHtml("#808080")
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
                         Next
                     ElseIf intRow = ColumnIndex.Trading Then
                         gridlist.TextMatrix(intRow, 1) = "*Trading (Days)"
-                        For intColumn = 2 To intPage
+                        For intColumn = 2 To intLastColumn
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.BackColorMatrix(intRow, intColumn) = System.Drawing.ColorTranslator.FromHtml("#808080")
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
                         Next
                     ElseIf intRow = ColumnIndex.Volatility Then
                         gridlist.TextMatrix(intRow, 1) = "Volatility"
-                        For intColumn = 2 To intPage
+                        For intColumn = 2 To intLastColumn
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
                         Next
                     ElseIf intRow = ColumnIndex.BlackScholes Then
                         gridlist.TextMatrix(intRow, 1) = "BlackScholes (BS)"
-                        For intColumn = 2 To intPage
+                        For intColumn = 2 To intLastColumn
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
                         Next
                     ElseIf intRow = ColumnIndex.AllInPremium Then
                         gridlist.TextMatrix(intRow, 1) = "All in Premium (%)"
-                        For intColumn = 2 To intPage
+                        For intColumn = 2 To intLastColumn
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
                         Next
                     ElseIf intRow = ColumnIndex.PremiumOnBS Then
                         gridlist.TextMatrix(intRow, 1) = "Premium on BS (%)"
-                        For intColumn = 2 To intPage
+                        For intColumn = 2 To intLastColumn
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
                         Next
                     ElseIf intRow = ColumnIndex.GearingRatio Then
                         gridlist.TextMatrix(intRow, 1) = "Gearing Ratio"
-                        For intColumn = 2 To intPage
+                        For intColumn = 2 To intLastColumn
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
                         Next
                     ElseIf intRow = ColumnIndex.Delta Then
                         gridlist.TextMatrix(intRow, 1) = "Delta"
-                        For intColumn = 2 To intPage
+                        For intColumn = 2 To intLastColumn
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
                         Next
                     ElseIf intRow = ColumnIndex.DeltaElasticity Then
                         gridlist.TextMatrix(intRow, 1) = "Delta Elasticity"
-                        For intColumn = 2 To intPage
+                        For intColumn = 2 To intLastColumn
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
                         Next
                     ElseIf intRow = ColumnIndex.Turnover Then
                         gridlist.TextMatrix(intRow, 1) = "Turnover (Units)"
-                        For intColumn = 2 To intPage
+                        For intColumn = 2 To intLastColumn
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
                         Next
                     ElseIf intRow = ColumnIndex.NoWarrant Then
                         gridlist.TextMatrix(intRow, 1) = "No.Warrant (Units)"
-                        For intColumn = 2 To intPage
+                        For intColumn = 2 To intLastColumn
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
                         Next
                     ElseIf intRow = ColumnIndex.DiscountPremium Then
                         gridlist.TextMatrix(intRow, 1) = "Discount(D)/Premium(P)"
-                        For intColumn = 2 To intPage
+                        For intColumn = 2 To intLastColumn
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
                         Next
                     ElseIf intRow = ColumnIndex.PerDiscountPremium Then
                         gridlist.TextMatrix(intRow, 1) = "   % Discount(D)/Premium(P)"
-                        For intColumn = 2 To intPage
+                        For intColumn = 2 To intLastColumn
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
 
                         Next
                     ElseIf intRow = ColumnIndex.InOutMoney Then
                         gridlist.TextMatrix(intRow, 1) = "In/Out Money"
-                        For intColumn = 2 To intPage
+                        For intColumn = 2 To intLastColumn
                             gridlist.TextMatrix(intRow, intColumn) = ""
                             gridlist.ForeColorMatrix(intRow, intColumn) = Drawing.Color.White
                         Next
@@ -1410,11 +1410,11 @@ Public Class wcWarrant
     Public Sub ClearListOfSymbol()
         Try
             ListOfSymbols.Clear()
-            For nR As Single = 2 To oPages.ActivePage.Warrants.Count + 1
-                oPages.ActiveWarrant = oPages.ActivePage.Warrants(nR - 2)
-                If Not gridlist.TextMatrix(ColumnIndex.Share, nR) = "" AndAlso Not gridlist.TextMatrix(ColumnIndex.Share, nR) = "Enter" Then
-                    For nc As Single = ColumnIndex.Share To ColumnIndex.InOutMoney
-                        gridlist.TextMatrix(nc, nR) = ""
+            For nCol As Single = 2 To oPages.ActivePage.Warrants.Count + 1
+                oPages.ActiveWarrant = oPages.ActivePage.Warrants(nCol - 2)
+                If Not gridlist.TextMatrix(ColumnIndex.Share, nCol) = "" AndAlso Not gridlist.TextMatrix(ColumnIndex.Share, nCol) = "Enter" Then
+                    For nRow As Single = ColumnIndex.Share To ColumnIndex.InOutMoney
+                        gridlist.TextMatrix(nRow, nCol) = ""
                     Next
                     FlagMouseWheel = False
                 End If
@@ -1751,11 +1751,11 @@ Public Class wcWarrant
                         Top = gridlist.GetCellTop(Row, oPages.ActiveWarrant.Column)
 
                         If Row = ColumnIndex.Share Then
-                            Dim strl1 As String = oPages.ActiveWarrant.Share
-                            If strl1 = "" Then
+                            Dim strText As String = oPages.ActiveWarrant.Share
+                            If strText = "" Then
                                 ComboBox_AutoComplete.Text = ""
                             Else
-                                ComboBox_AutoComplete.Text = strl1
+                                ComboBox_AutoComplete.Text = strText
                                 ComboBox_AutoComplete.SelectionLength = Len(ComboBox_AutoComplete.Text)
                             End If
                             ComboBox_AutoComplete.Left = Left
@@ -1771,11 +1771,11 @@ Public Class wcWarrant
                         ElseIf Row = ColumnIndex.DividentYield Then
 
                             If Not gridlist.TextMatrix(ColumnIndex.Share, oPages.ActiveWarrant.Column) = "" AndAlso Not gridlist.TextMatrix(ColumnIndex.Share, oPages.ActiveWarrant.Column) = "Enter" Then
-                                Dim strl1 As String = gridlist.TextMatrix(Row, oPages.ActiveWarrant.Column)
-                                If strl1 = "" Then
+                                Dim strText As String = gridlist.TextMatrix(Row, oPages.ActiveWarrant.Column)
+                                If strText = "" Then
                                     TextBox_Dividend.Text = ""
                                 Else
-                                    TextBox_Dividend.Text = strl1
+                                    TextBox_Dividend.Text = strText
                                     TextBox_Dividend.SelectionLength = Len(TextBox_Dividend.Text)
                                 End If
 
@@ -1792,11 +1792,11 @@ Public Class wcWarrant
                         ElseIf Row = ColumnIndex.RiskFreeRate Then
 
                             If Not gridlist.TextMatrix(ColumnIndex.Share, oPages.ActiveWarrant.Column) = "" AndAlso Not gridlist.TextMatrix(ColumnIndex.Share, oPages.ActiveWarrant.Column) = "Enter" Then
-                                Dim strl1 As String = gridlist.TextMatrix(Row, oPages.ActiveWarrant.Column)
-                                If strl1 = "" Then
+                                Dim strText As String = gridlist.TextMatrix(Row, oPages.ActiveWarrant.Column)
+                                If strText = "" Then
                                     TextBox_RiskFreeRate.Text = ""
                                 Else
-                                    TextBox_RiskFreeRate.Text = strl1
+                                    TextBox_RiskFreeRate.Text = strText
                                     TextBox_RiskFreeRate.SelectionLength = Len(TextBox_RiskFreeRate.Text)
                                 End If
 
@@ -1847,8 +1847,7 @@ Public Class wcWarrant
     ''' <summary>
     ''' Divides the width left after the label column equally among the warrant columns, never below
     ''' MinWidthColumn2. Example: width 860, MinWidthColumn1 200 and 4 warrants give Round(25 * 660
-    ''' / 100) = 165 per column. TotalPage holds the number of warrants on one page, not a page
-    ''' count.
+    ''' / 100) = 165 per column.
     ''' </summary>
     Private Sub ResizePictureBox()
         Try
@@ -1859,16 +1858,16 @@ Public Class wcWarrant
             ' Before load, the grid has no columns to size.
             If Loaded = True Then
 
-                Dim TotalPage As Integer = oPages.ActivePage.Warrants.Count
+                Dim TotalWarrant As Integer = oPages.ActivePage.Warrants.Count
                 gridlist.ColumnWidth(1) = MinWidthColumn1
 
-                If TotalPage > 1 Then 'guard all in one page
-                    NewColumnWidth = Round((100 / TotalPage) * (PictureBox1.Width - MinWidthColumn1) / 100)
+                If TotalWarrant > 1 Then 'guard all in one page
+                    NewColumnWidth = Round((100 / TotalWarrant) * (PictureBox1.Width - MinWidthColumn1) / 100)
                 Else
                     NewColumnWidth = Round((100 * (PictureBox1.Width - MinWidthColumn1)) / 100)
                 End If
 
-                For intColumn = 2 To TotalPage + 1
+                For intColumn = 2 To TotalWarrant + 1
                     ' Set new column width
 
                     If NewColumnWidth < MinWidthColumn2 Then
@@ -1920,13 +1919,13 @@ Public Class wcWarrant
             ' request. Only a new known symbol is fetched.
             If strEn = "" Then
                 ClearGridlist(oPages.ActiveWarrant.Column)
-                CheckStepAgian()
+                CheckStepAgain()
                 PictureBox1.Refresh()
             ElseIf CheckInAutoComplete(strEn) = False Then
-                CheckStepAgian()
+                CheckStepAgain()
             ElseIf Not strEn = "" AndAlso CheckInAutoComplete(strEn) = True _
                 AndAlso oPages.ActiveWarrant.Share.ToUpper = strEn.ToUpper Then
-                CheckStepAgian()
+                CheckStepAgain()
             Else
                 Call GetWebService(strEn)
             End If
@@ -1950,13 +1949,13 @@ Public Class wcWarrant
 
                 If strEn = "" Then
                     ClearGridlist(oPages.ActiveWarrant.Column)
-                    CheckStepAgian()
+                    CheckStepAgain()
                     PictureBox1.Refresh()
                 ElseIf CheckInAutoComplete(strEn) = False Then
-                    CheckStepAgian()
+                    CheckStepAgain()
                 ElseIf Not strEn = "" AndAlso CheckInAutoComplete(strEn) = True _
                     AndAlso oPages.ActiveWarrant.Share.ToUpper = strEn.ToUpper Then
-                    CheckStepAgian()
+                    CheckStepAgain()
                 Else
 
                     Call GetWebService(strEn)
@@ -2005,10 +2004,10 @@ Public Class wcWarrant
                 FlagKeyDown = True
                 Dim strEn As String = ComboBox_AutoComplete.Text.ToUpper
                 If CheckInAutoComplete(strEn) = False Then
-                    CheckStepAgian()
+                    CheckStepAgain()
                 ElseIf Not strEn = "" AndAlso CheckInAutoComplete(strEn) = True _
                     AndAlso oPages.ActiveWarrant.Share.ToUpper = strEn.ToUpper Then
-                    CheckStepAgian()
+                    CheckStepAgain()
                 Else
                     Call GetWebService(strEn)
                 End If
@@ -2020,7 +2019,7 @@ Public Class wcWarrant
         Catch ex As Exception
         End Try
     End Sub
-    Private Sub CheckStepAgian()
+    Private Sub CheckStepAgain()
         Try
             Dim index As Integer = oPages.ActivePage.Warrants.IndexOf(oPages.ActiveWarrant)
             If index = 0 Then
@@ -2112,8 +2111,8 @@ Public Class wcWarrant
                 With oPages.ActiveWarrant
                     .Share = oEncryptDecrypt.Decode(strArr(0))
                     If Not strArr(1) = "" Then
-                        Dim strF() As String = strArr(1).Split("/")  'Chg dateformat
-                        .ItemOne = strF(2) & "/" & strF(1) & "/" & strF(0)
+                        Dim strDate() As String = strArr(1).Split("/")  'Chg dateformat
+                        .ItemOne = strDate(2) & "/" & strDate(1) & "/" & strDate(0)
                         .ExpirationDate = CheckDateTimeFormat(strArr(1))
                     End If
                     .StrK = CDbl(strArr(2))
@@ -2322,22 +2321,22 @@ Public Class wcWarrant
         Dim strResult As String = ""
         Dim strArr() As String = Nothing
 
-        Dim strResult2() As String = Nothing
+        Dim strGroups() As String = Nothing
         GetDC()
         Try
             strResult = e.Result
-            strResult2 = Nothing
-            strResult2 = strResult.Split("|")
-            For j As Integer = 0 To strResult2.Length - 1
-                If Not strResult2(j) = "" Then
+            strGroups = Nothing
+            strGroups = strResult.Split("|")
+            For j As Integer = 0 To strGroups.Length - 1
+                If Not strGroups(j) = "" Then
 
-                    strArr = Split(strResult2(j), ";")
+                    strArr = Split(strGroups(j), ";")
                     oPages.ActiveWarrant = oPages.ActivePage.Warrants(j)
                     With oPages.ActiveWarrant
                         .Share = oEncryptDecrypt.Decode(strArr(0))
                         If Not strArr(1) = "" Then
-                            Dim strF() As String = strArr(1).Split("/")  'Chg dateformat
-                            .ItemOne = strF(2) & "/" & strF(1) & "/" & strF(0)
+                            Dim strDate() As String = strArr(1).Split("/")  'Chg dateformat
+                            .ItemOne = strDate(2) & "/" & strDate(1) & "/" & strDate(0)
                             .ExpirationDate = CheckDateTimeFormat(strArr(1))
                         End If
                         .StrK = CDbl(strArr(2))
@@ -2406,23 +2405,23 @@ Public Class wcWarrant
             ' Slots cleared in LoadSymbolList for unknown symbols are reported here as emptied.
             ' Each 'page;slot' entry raises one set of four ItemChanged events with empty values.
             If FlagRemove Then
-                If Not arrRemoveSymbol = "" Then
-                    Dim strF() As String = Nothing
-                    Dim strFF() As String = Nothing
+                If Not strRemoveSymbol = "" Then
+                    Dim strSlots() As String = Nothing
+                    Dim strSlot() As String = Nothing
 
-                    strF = Split(arrRemoveSymbol, "|")
-                    For index As Single = 0 To strF.Length - 1
-                        strFF = Split(strF(index), ";")
-                        RaiseEvent ItemChanged(CInt(strFF(0)), CSng(strFF(1)), "SymbolList", "")
-                        RaiseEvent ItemChanged(CInt(strFF(0)), CSng(strFF(1)), "Dividend", "")
-                        RaiseEvent ItemChanged(CInt(strFF(0)), CSng(strFF(1)), "Riskfreerate", "")
-                        RaiseEvent ItemChanged(CInt(strFF(0)), CSng(strFF(1)), "Tradingday", "")
+                    strSlots = Split(strRemoveSymbol, "|")
+                    For index As Single = 0 To strSlots.Length - 1
+                        strSlot = Split(strSlots(index), ";")
+                        RaiseEvent ItemChanged(CInt(strSlot(0)), CSng(strSlot(1)), "SymbolList", "")
+                        RaiseEvent ItemChanged(CInt(strSlot(0)), CSng(strSlot(1)), "Dividend", "")
+                        RaiseEvent ItemChanged(CInt(strSlot(0)), CSng(strSlot(1)), "Riskfreerate", "")
+                        RaiseEvent ItemChanged(CInt(strSlot(0)), CSng(strSlot(1)), "Tradingday", "")
 
                     Next
 
                 End If
                 FlagRemove = False
-                arrRemoveSymbol = ""
+                strRemoveSymbol = ""
             End If
 
         Catch ex As Exception
@@ -2472,7 +2471,7 @@ Public Class wcWarrant
                     Exit Sub
                 ElseIf Not strSymbolList = "" Then
                     If CheckInAutoComplete(strSymbolList) = False Then
-                        CheckStepAgian()
+                        CheckStepAgain()
                     Else
                         Call GetWebService(strSymbolList)
                     End If
@@ -2555,13 +2554,13 @@ Public Class wcWarrant
 
         ' Add any initialization after the InitializeComponent() call.
 
-        frmMainAppRef = Me
+        wcMainAppRef = Me
     End Sub
 
     Public WithEvents WebService As New TorneRel.Libraries.WebService.wsRef.Service
     Public WithEvents WebServiceStart As New TorneRel.Libraries.WebService.wsRef.Service
     Public WithEvents gridlist As New TorneRel.Libraries.StockGridView.StockGridList
-    Dim arrRemoveSymbol As String = Nothing
+    Dim strRemoveSymbol As String = Nothing
     Dim FlagRemove As Boolean = False
     Dim WarrantSymbol As String = ""
     Dim oMsg As New TorneRel.Libraries.BroadcastMsg.Message
