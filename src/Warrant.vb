@@ -561,7 +561,6 @@ Public Class Warrant
                     wcWar.DateNow = CDate(wcWar.DateNow).Year - 543 & "-" & CDate(wcWar.DateNow).Month & "-" & CDate(wcWar.DateNow).Day
                 End If
             Else
-                Dim sfrmTime As String = "yyyy-MM-dd HH:mm:ss"
                 Dim dtParseDate As New DateTime
                 Dim strDateNow = wcWar.DateNow
                 Dim sGetformatTime As String = ""
@@ -579,11 +578,7 @@ Public Class Warrant
                 End If
                 If DateTime.TryParseExact(strDateNow, sGetformatTime, _
                     CultureInfo.InvariantCulture, DateTimeStyles.None, dtParseDate) Then
-                    If sfrmTime <> "" Then
-                        wcWar.DateNow = dtParseDate.ToString(sfrmTime, oGlobalCulture)
-                    Else
-                        wcWar.DateNow = dtParseDate.ToString()
-                    End If
+                    wcWar.DateNow = dtParseDate.ToString("yyyy-MM-dd HH:mm:ss", oGlobalCulture)
                 End If
             End If
 

@@ -44,7 +44,6 @@ Public Class wcWarrant
     Dim m_FlashColor As System.Drawing.Color = Drawing.Color.LightGray
     Dim m_HeaderBgColor As System.Drawing.Color = Drawing.Color.Blue
     Dim m_SubHeaderBgColor As System.Drawing.Color = System.Drawing.Color.DimGray
-    Dim _Dividend As String
     Dim _RiskFreeRate As String
     Dim _Trading As String
 
@@ -435,10 +434,10 @@ Public Class wcWarrant
         Set(ByVal Value As Integer)
             If Not WebService Is Nothing Then
                 ' WebClientProtocol.Timeout is given in milliseconds.
-                CType(WebService, System.Web.Services.Protocols.WebClientProtocol).Timeout = Value
+                WebService.Timeout = Value
             End If
             If Not WebServiceStart Is Nothing Then
-                CType(WebServiceStart, System.Web.Services.Protocols.WebClientProtocol).Timeout = Value
+                WebServiceStart.Timeout = Value
             End If
         End Set
     End Property
@@ -457,10 +456,10 @@ Public Class wcWarrant
     Public WriteOnly Property SetMySoapVersion As System.Web.Services.Protocols.SoapProtocolVersion
         Set(ByVal Value As System.Web.Services.Protocols.SoapProtocolVersion)
             If Not WebService Is Nothing Then
-                CType(WebService, System.Web.Services.Protocols.SoapHttpClientProtocol).SoapVersion = Value
+                WebService.SoapVersion = Value
             End If
             If Not WebServiceStart Is Nothing Then
-                CType(WebServiceStart, System.Web.Services.Protocols.SoapHttpClientProtocol).SoapVersion = Value
+                WebServiceStart.SoapVersion = Value
             End If
         End Set
     End Property
@@ -484,8 +483,7 @@ Public Class wcWarrant
     Sub LoadSymbolList(ByVal _SymbolList As String, ByVal _Trading As String, ByVal _Dividend As String, ByVal _RiskFreeRate As String, ByVal _IdxPage As Integer)
         Try
 
-            Dim strSymbolTemp As String = Replace(_SymbolList, ";", "")
-            If FlagGetWs = True AndAlso (Not strSymbolTemp = "") Then
+            If FlagGetWs = True AndAlso (Not Replace(_SymbolList, ";", "") = "") Then
                 Dim strList As String = ""
 
                 Dim SymbolList() As String = Split(_SymbolList, ";")
@@ -2104,7 +2102,7 @@ Public Class wcWarrant
             GetDC()
             strResult = e.Result
 
-            If strResult <> "" AndAlso Not strResult = "" Then
+            If strResult <> "" Then
                 strArr = Split(strResult, ";")
                 ' ActiveWarrant must still be the slot the request was sent for. The FlagGetWs
                 ' gate blocks the mouse, key and edit handlers that would move it.
@@ -2155,11 +2153,9 @@ Public Class wcWarrant
                     Else
                         .PerCentChange = 0
                     End If
-                    _Dividend = -1
                     ' Dividend stays -1 unless the reply has a 13th field. When that field exists,
                     ' it replaces -1 even if it is empty.
-                    If _Dividend = -1 AndAlso UBound(strArr) >= 12 Then _Dividend = strArr(12)
-                    .DividentYield = _Dividend
+                    .DividentYield = If(UBound(strArr) >= 12, strArr(12), "-1")
                     .Ceiling = strArr(13)
                     If CDbl(.Ceiling) = 0 Then .Ceiling = 99999
                     .Floor = strArr(14)
@@ -2325,7 +2321,6 @@ Public Class wcWarrant
         GetDC()
         Try
             strResult = e.Result
-            strGroups = Nothing
             strGroups = strResult.Split("|")
             For j As Integer = 0 To strGroups.Length - 1
                 If Not strGroups(j) = "" Then
@@ -2371,9 +2366,7 @@ Public Class wcWarrant
                         Else
                             .PerCentChange = 0
                         End If
-                        _Dividend = -1
-                        If _Dividend = -1 AndAlso UBound(strArr) >= 12 Then _Dividend = strArr(12)
-                        .DividentYield = _Dividend
+                        .DividentYield = If(UBound(strArr) >= 12, strArr(12), "-1")
                         .Ceiling = strArr(13)
                         .Floor = strArr(14)
                         .BoardLot = strArr(15)
