@@ -1939,7 +1939,7 @@ Public Class wcWarrant
     Private Sub ComboBox_AutoComplete_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles ComboBox_AutoComplete.KeyPress
         Try
             If Not ComboBox_AutoComplete.Visible Then Exit Sub
-            If Asc(e.KeyChar) = 13 And Not m_AutoComplete = True Then
+            If Asc(e.KeyChar) = Keys.Enter And Not m_AutoComplete = True Then
 
                 FlagKeyDown = False
 
@@ -2246,7 +2246,7 @@ Public Class wcWarrant
     ''' </summary>
     Private Sub TextBox_Dividend_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles TextBox_Dividend.KeyPress
         Try
-            If IsNumeric(TextBox_Dividend.Text) = True AndAlso Asc(e.KeyChar) = 13 Then
+            If IsNumeric(TextBox_Dividend.Text) = True AndAlso Asc(e.KeyChar) = Keys.Enter Then
                 If oPages.ActiveWarrant.DividentYield <> TextBox_Dividend.Text Then
                     oPages.ActiveWarrant.DividentYield = TextBox_Dividend.Text
                     oPages.ActiveWarrant.Calculate_Bt(Me)
@@ -2262,7 +2262,7 @@ Public Class wcWarrant
     Private Sub TextBox_RiskFreeRate_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles TextBox_RiskFreeRate.KeyPress
 
         Try
-            If IsNumeric(TextBox_RiskFreeRate.Text) = True AndAlso Asc(e.KeyChar) = 13 Then
+            If IsNumeric(TextBox_RiskFreeRate.Text) = True AndAlso Asc(e.KeyChar) = Keys.Enter Then
                 If oPages.ActiveWarrant.RiskFreeRate <> TextBox_RiskFreeRate.Text Then
                     oPages.ActiveWarrant.RiskFreeRate = TextBox_RiskFreeRate.Text
                     oPages.ActiveWarrant.Calculate_Bt(Me)

@@ -153,7 +153,7 @@ Public Class Host
     Public Sub Enter(ByVal oBox As Control, ByVal strText As String)
         oBox.Text = strText
         If TypeOf oBox Is TextBox Then
-            Fire(oBox, "OnKeyPress", New KeyPressEventArgs(ChrW(13)))
+            Fire(oBox, "OnKeyPress", New KeyPressEventArgs(ControlChars.Cr))
         Else
             Fire(oBox, "OnKeyDown", New KeyEventArgs(Keys.Enter))
         End If
